@@ -70,6 +70,10 @@ Module MimeTiaProt
     Public MimeTia_chksum As Integer = &HFFFF
     Public MimeTia_key As Byte = 0
     Public MimeTia_DSP_nr As Integer
+    ''' <summary>
+    ''' How long receive waits for a whole answer, in milliseconds.
+    ''' </summary>
+    Public Receive_timeout As UInt32 = 5500
 
     '#######################################################################
     Public Const STX As Integer = &H3C
@@ -99,6 +103,9 @@ Module MimeTiaProt
     Public Const MON_PING_BOOT_RUN_CHK_OK As Integer = &H1
     Public Const MON_PING_BOOT_RUN_CHK_NOK As Integer = &H2
     Public Const MON_PING_FLASHAPI_RUN As Integer = &H3
+
+    Public Const BOOT_AUTOBAUD As Integer = &H41
+    Public Const BOOT_KEY As Integer = &H8AA
     '#######################################################################
 
 
@@ -108,7 +115,7 @@ Module MimeTiaProt
     ''' <summary>
     ''' Packet size in 16-bit words, so a full packet carries 512 data bytes.
     ''' </summary>
-    Private Const PACKAGE_SIZE As Integer = &H100
+    Public Const PACKAGE_SIZE As Integer = &H100
 
     ''' <summary>
     ''' Raw write with no escaping and no checksum update. It is used for the STX and ETX markers
@@ -146,7 +153,7 @@ Module MimeTiaProt
     ''' One table-driven step of the 16-bit checksum. sbyte1 is bits 8..15 and sbyte2 is bits 0..7,
     ''' e.g. &amp;H1234 splits into &amp;H12 and &amp;H34. Every frame starts from &amp;HFFFF.
     ''' </summary>
-    Private Sub calc_chksum(ByRef chksum As Integer, ByVal data As Byte)
+    Public Sub calc_chksum(ByRef chksum As Integer, ByVal data As Byte)
         Dim sbyte1 As Byte = CType((chksum >> 8) And &HFF, Byte)
         Dim sbyte2 As Byte = CType(chksum And &HFF, Byte)
         Dim ui As Byte = 0
@@ -175,79 +182,16 @@ Module MimeTiaProt
             ' A segment starting below offset is skipped whole, not trimmed.
             If act_addr >= offset Then
                 For j As UInt32 = act_addr To ending Step PACKAGE_SIZE
-                    MimeTia_address = 0
-                    MimeTia_chksum = &HFFFF
-
-                    push_data(STX)
-                    push_datadle(CType(DSP_nr, Byte))
-
-                    Select Case Type
-
-                        Case API_SEND
-                            push_datadle(BOOT_SEND_API)
-
-                        Case SW_SEND
-                            push_datadle(BOOT_PRGM)
-                    End Select
-
+                    ' Full packages of 256 words, and the rest in the last one.
+                    Dim count As UInt32 = ending - j + 1
+                    If j + PACKAGE_SIZE < ending Then count = PACKAGE_SIZE
+                    Dim data(count - 1) As UInt16
+                    For cnt As UInt32 = 0 To count - 1
+                        data(cnt) = Memory.Buffer(j + cnt)
+                    Next
                     ' Only the low byte of the packet counter is sent, so it wraps after 255. The
                     ' counter keeps running across segments.
-                    push_datadle(CType((packnumber And &HFF), Byte))
-
-                    'blockes of 256 byte
-                    'begin
-                    If j + PACKAGE_SIZE < ending Then
-
-                        ' Length &H0204 = 516: four address bytes plus 256 words of two bytes
-                        ' each.
-                        push_datadle(CType(2, Byte))
-                        push_datadle(CType(4, Byte))
-
-                        ' Word address, most significant byte first.
-                        push_datadle(CType((j >> 24) And &HFF, Byte))
-                        push_datadle(CType((j >> 16) And &HFF, Byte))
-                        push_datadle(CType((j >> 8) And &HFF, Byte))
-                        push_datadle(CType((j >> 0) And &HFF, Byte))
-
-
-                        For cnt As UInt32 = j To j + 256 - 1
-                            push_datadle(CType(((Memory.Buffer(CType(cnt, Integer))) >> 8) And &HFF, Byte))
-                            push_datadle(CType(((Memory.Buffer(CType(cnt, Integer))) And &HFF), Byte))
-                        Next
-                        'end
-
-                    Else
-                        ' Length is 4 plus two bytes per remaining word. For example, j = &H2000
-                        ' and ending = &H203F give 64 words and 4 + 128 = 132, sent as &H00 &H84.
-                        push_datadle(CType((4 + ((ending - (j) + 1) * 2) >> 8) And &HFF, Byte))
-                        push_datadle(CType((4 + ((ending - (j) + 1) * 2)) And &HFF, Byte))
-
-                        push_datadle(CType((j >> 24) And &HFF, Byte))
-                        push_datadle(CType((j >> 16) And &HFF, Byte))
-                        push_datadle(CType((j >> 8) And &HFF, Byte))
-                        push_datadle(CType((j >> 0) And &HFF, Byte))
-
-                        For cnt As UInt32 = j To ending
-                            push_datadle(CType(((Memory.Buffer(CType(cnt, Integer))) >> 8) And &HFF, Byte))
-                            push_datadle(CType(((Memory.Buffer(CType(cnt, Integer))) And &HFF), Byte))
-                        Next
-
-                    End If
-
-
-                    ' Copy the checksum before appending it. push_datadle keeps feeding
-                    ' MimeTia_chksum, so reading it after the first byte would send a different
-                    ' value. The low byte goes first, which is the order the receiver's zero check
-                    ' relies on.
-                    Dim chksum As UInt32 = CType(MimeTia_chksum, UInt32)
-                    push_datadle(CType(chksum And &HFF, Byte))
-                    push_datadle(CType((chksum >> 8) And &HFF, Byte))
-
-                    push_data(ETX)
-                    ' True means failure. Or evaluates both sides, so the reply is still read
-                    ' after a failed send. receive(0) is the first element of the reply array,
-                    ' which MSG_Handler leaves at zero for a program packet.
-                    If send() Or (receive(0) <> 0) Then
+                    If Send_Package(DSP_nr, Type, j, count, packnumber, data, 2) Then
                         Return True
                     End If
                     packnumber += 1
@@ -256,6 +200,91 @@ Module MimeTiaProt
             End If
 
         Next
+    End Function
+
+    ''' <summary>
+    ''' Sends one package of count units from data() at address and reads its answer. Each unit
+    ''' goes high byte first in unit_bytes bytes: 2 for the DSPs' 16-bit words, 1 for a byte image.
+    ''' Returns True when the send or the answer fails.
+    ''' </summary>
+    Public Function Send_Package(ByVal DSP_nr As UInt32, ByVal Type As UInt32, ByVal address As UInt32, ByVal count As UInt32, ByVal packnumber As UInt32, ByVal data() As UInt16, ByVal unit_bytes As UInt32) As Boolean
+        ' Length is four address bytes plus the units: 256 words give &H0204 = 516, 64 words give
+        ' 4 + 128 = 132, sent as &H00 &H84.
+        Dim lnt As UInt32 = 4 + count * unit_bytes
+
+        MimeTia_address = 0
+        MimeTia_chksum = &HFFFF
+
+        push_data(STX)
+        push_datadle(CType(DSP_nr And &HFF, Byte))
+
+        Select Case Type
+
+            Case API_SEND
+                push_datadle(BOOT_SEND_API)
+
+            Case SW_SEND
+                push_datadle(BOOT_PRGM)
+        End Select
+
+        push_datadle(CType((packnumber And &HFF), Byte))
+        push_datadle(CType((lnt >> 8) And &HFF, Byte))
+        push_datadle(CType(lnt And &HFF, Byte))
+
+        ' Word address, most significant byte first.
+        push_datadle(CType((address >> 24) And &HFF, Byte))
+        push_datadle(CType((address >> 16) And &HFF, Byte))
+        push_datadle(CType((address >> 8) And &HFF, Byte))
+        push_datadle(CType((address >> 0) And &HFF, Byte))
+
+        For cnt As UInt32 = 0 To count - 1
+            If unit_bytes = 2 Then push_datadle(CType((data(cnt) >> 8) And &HFF, Byte))
+            push_datadle(CType(data(cnt) And &HFF, Byte))
+        Next
+
+        ' Copy the checksum before appending it. push_datadle keeps feeding MimeTia_chksum, so
+        ' reading it after the first byte would send a different value. The low byte goes first,
+        ' which is the order the receiver's zero check relies on.
+        Dim chksum As UInt32 = CType(MimeTia_chksum, UInt32)
+        push_datadle(CType(chksum And &HFF, Byte))
+        push_datadle(CType((chksum >> 8) And &HFF, Byte))
+
+        push_data(ETX)
+        ' True means failure. Or evaluates both sides, so the reply is still read after a failed
+        ' send. receive(0) is the first element of the reply array, which MSG_Handler leaves at
+        ' zero for a program packet.
+        Return send() Or (receive(0) <> 0)
+    End Function
+
+    ''' <summary>
+    ''' Reads count words from address with BOOT_RD_FLASH. The request carries the address most
+    ''' significant byte first and the word count high byte first; the answer carries the words.
+    ''' </summary>
+    Public Function Read_Flash(ByVal DSP_nr As UInt32, ByVal address As UInt32, ByVal count As UInt32) As UInt32()
+        MimeTia_chksum = &HFFFF
+        MimeTia_address = 0
+        push_data(STX)
+        push_datadle(CType(DSP_nr And &HFF, Byte))
+        push_datadle(BOOT_RD_FLASH)
+        ' Packet number 0, then length 0006: four address bytes and two count bytes.
+        push_datadle(CType(0, Byte))
+        push_datadle(CType(0, Byte))
+        push_datadle(CType(6, Byte))
+        push_datadle(CType((address >> 24) And &HFF, Byte))
+        push_datadle(CType((address >> 16) And &HFF, Byte))
+        push_datadle(CType((address >> 8) And &HFF, Byte))
+        push_datadle(CType(address And &HFF, Byte))
+        push_datadle(CType((count >> 8) And &HFF, Byte))
+        push_datadle(CType(count And &HFF, Byte))
+
+        Dim chksum As UInt32 = MimeTia_chksum
+        push_datadle(CType(chksum And &HFF, Byte))
+        push_datadle(CType((chksum >> 8) And &HFF, Byte))
+        push_data(ETX)
+        If send() Then
+            Throw New IO.IOException("Error in sending !")
+        End If
+        Return receive()
     End Function
 
     Public Function Erase_Flash(ByVal DSP_nr As UInt32, ByVal sector As UInt32) As Boolean
@@ -476,6 +505,7 @@ Module MimeTiaProt
         Do
 
             ' Bytes are processed only if count is nonzero after this call.
+            count = 0
             GlobalVariables.Port.Read(tmp, 0, count)
 
             For i As Integer = 0 To count - 1
@@ -532,9 +562,9 @@ Module MimeTiaProt
             ' UI events run during the wait. A command started from one of them would overwrite
             ' MimeTia_buffer and MimeTia_chksum while this receive is still using them.
             My.Application.DoEvents()
-            ' Each pass sleeps 50 ms, so the timeout fires on the 111th pass, at least about 5.5 s
+            ' Each pass sleeps 50 ms, so the timeout fires once Receive_timeout ms have passed
             ' without a complete frame.
-            If time > 110 Then
+            If time * 50 > Receive_timeout Then
                 Throw New IO.IOException("Receive timeout!")
             End If
         Loop While Not (End_of_data = True)
@@ -583,6 +613,11 @@ Module MimeTiaProt
             Case BOOT_CLR_SECT
             Case BOOT_CLR_EEP
             Case BOOT_RD_FLASH
+                ' The payload is the words read, each high byte first.
+                ReDim tmp(lnt \ 2 - 1)
+                For addr = 0 To lnt \ 2 - 1
+                    tmp(addr) = MimeTia_buffer(5 + 2 * addr) * 256 + MimeTia_buffer(6 + 2 * addr)
+                Next
             Case BOOT_PRGM
             Case MON_MB_READ
                 ReDim tmp(1)
@@ -606,6 +641,78 @@ Module MimeTiaProt
         End Select
         Return tmp
 
+    End Function
+
+    ''' <summary>
+    ''' How Send_PRG_boot hands the API on: block by block.
+    ''' </summary>
+    Public Enum DL_type
+        Block
+    End Enum
+
+    ''' <summary>
+    ''' Sends the downloader image to the DSP's ROM serial boot loader, which runs while the boot
+    ''' jumper is set. The autobaud character "A" goes first and must come back as its echo. Then
+    ''' follows the loader's stream of 16-bit words, each low byte first: the key &amp;H08AA, eight
+    ''' reserved words of 0, the entry point (the first block's start, high word then low word),
+    ''' every block as its word count, its address (high word, low word) and its words, and a word
+    ''' count of 0 at the end. Returns True on failure.
+    ''' </summary>
+    Public Function boot_send(ByVal Memory As DSP_Memory) As Boolean
+        Dim stream As New List(Of Byte)
+        Dim echo As Byte = 0
+        Dim time As UInt32 = 0
+        Try
+            GlobalVariables.Port.Clear()
+            If GlobalVariables.Port.Write(New Byte() {BOOT_AUTOBAUD}, 0, 1) Then Return True
+            ' Read1byte gives 0 while nothing has come, so the loop waits for the first byte.
+            Do While echo = 0
+                If time * 50 > Receive_timeout Then Return True
+                System.Threading.Thread.Sleep(50)
+                time += 1
+                echo = GlobalVariables.Port.Read1byte()
+            Loop
+            If echo <> BOOT_AUTOBAUD Then Return True
+
+            push_boot_word(stream, BOOT_KEY)
+            For reserved As Integer = 1 To 8
+                push_boot_word(stream, 0)
+            Next
+            push_boot_word(stream, Memory.Start_Addresses(0) >> 16)
+            push_boot_word(stream, Memory.Start_Addresses(0) And &HFFFF)
+            For i As Integer = 0 To Memory.Start_Addresses.Count - 1
+                push_boot_word(stream, Memory.End_Addresses(i) - Memory.Start_Addresses(i) + 1)
+                push_boot_word(stream, Memory.Start_Addresses(i) >> 16)
+                push_boot_word(stream, Memory.Start_Addresses(i) And &HFFFF)
+                For address As UInt32 = Memory.Start_Addresses(i) To Memory.End_Addresses(i)
+                    push_boot_word(stream, Memory.Buffer(address))
+                Next
+            Next
+            push_boot_word(stream, 0)
+            Return GlobalVariables.Port.Write(stream.ToArray, 0, stream.Count)
+        Catch ex As Exception
+            Return True
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' One word of the boot loader's stream, low byte first.
+    ''' </summary>
+    Private Sub push_boot_word(ByVal stream As List(Of Byte), ByVal word As UInt32)
+        stream.Add(CType(word And &HFF, Byte))
+        stream.Add(CType((word >> 8) And &HFF, Byte))
+    End Sub
+
+    ''' <summary>
+    ''' Hands the API to the downloader that runs after boot_send: every block from offset up as
+    ''' API packages, through Send_PRG. Returns True on failure.
+    ''' </summary>
+    Public Function Send_PRG_boot(ByVal Memory As DSP_Memory, ByVal offset As UInt32, ByVal Type As DL_type) As Boolean
+        Try
+            Return Send_PRG(MimeTia_DSP_nr, API_SEND, Memory, offset)
+        Catch ex As Exception
+            Return True
+        End Try
     End Function
 
 End Module
