@@ -530,7 +530,8 @@ Module MimeTiaProt
                             calc_chksum(MimeTia_chksum, CType((tmp(i) Xor XDT), Byte))
                             dle = False
                         Else
-                            If (DLE = tmp(i)) Then
+                            ' The local dle hides the constant DLE, so the constant is named in full.
+                            If (MimeTiaProt.DLE = tmp(i)) Then
                                 dle = True
                             Else
                                 ' A valid frame ends with its own checksum, low byte first. Run

@@ -768,12 +768,12 @@ Public Class MimeTia_Downloader
         If ProgramWholeMemory = True Then
             block_start_address = Memory.Start_Addresses(0)
             block_end_address = Memory.End_Addresses(Memory.Start_Addresses.Count - 1)
-            If block_start_address >= start_address And block_end_address <= end_address Then SendRange(block_start_address, block_end_address, Memory, Type)
+            If block_start_address >= start_address And block_end_address <= end_address AndAlso SendRange(block_start_address, block_end_address, Memory, Type) Then Return True
         Else
             For block_number As Integer = 0 To Memory.Start_Addresses.Count - 1 Step 1
                 block_start_address = Memory.Start_Addresses(block_number)
                 block_end_address = Memory.End_Addresses(block_number)
-                If block_start_address >= start_address And block_end_address <= end_address Then SendRange(block_start_address, block_end_address, Memory, Type)
+                If block_start_address >= start_address And block_end_address <= end_address AndAlso SendRange(block_start_address, block_end_address, Memory, Type) Then Return True
             Next
         End If
     End Function
@@ -799,13 +799,13 @@ Public Class MimeTia_Downloader
                 For i As UInteger = 0 To PACKAGE_SIZE - 1 Step 1
                     Data_part(i) = Memory.Buffer(current_addr + i)
                 Next
-                DSP.Send_PRG(current_addr, PACKAGE_SIZE, package_number, Data_part, Type)
+                If DSP.Send_PRG(current_addr, PACKAGE_SIZE, package_number, Data_part, Type) Then Return True
             Else
                 ReDim Data_part(end_address - current_addr + 1)
                 For i As UInteger = 0 To end_address - current_addr Step 1
                     Data_part(i) = Memory.Buffer(current_addr + i)
                 Next
-                DSP.Send_PRG(current_addr, end_address - current_addr + 1, package_number, Data_part, Type)
+                If DSP.Send_PRG(current_addr, end_address - current_addr + 1, package_number, Data_part, Type) Then Return True
             End If
             package_number += 1
             current_addr = current_addr + next_address
