@@ -183,8 +183,43 @@ Module IntelHEXTool
     End Function
 
 
+    ''' <summary>
+    ''' Writes Memory's blocks as Intel HEX, the reader's inverse: one byte per address (the low byte
+    ''' of each Buffer word), data records of up to 16 bytes that never cross a 64K boundary, an
+    ''' extended linear address record wherever the upper 16 address bits change, and the end-of-
+    ''' file record. The writer is not closed here. Returns True only when an exception is thrown.
+    ''' </summary>
     Public Function IntelHEXTool_Writer(ByVal objWriter As StreamWriter, ByRef Memory As DSP_Memory) As Boolean
-
+        Dim Extended_Address As UInt32 = 0
+        Dim Address_32 As UInt32
+        Dim ByteCount As UInt32
+        Dim CheckSum As UInt32
+        Dim strLine As [String]
+        Try
+            For block As Integer = 0 To Memory.Start_Addresses.Count - 1
+                Address_32 = Memory.Start_Addresses(block)
+                Do While Address_32 <= Memory.End_Addresses(block)
+                    If (Address_32 >> 16) <> Extended_Address Then
+                        Extended_Address = Address_32 >> 16
+                        CheckSum = 2 + 4 + (Extended_Address >> 8) + (Extended_Address And &HFF)
+                        objWriter.WriteLine(":02000004" & Extended_Address.ToString("X4") & ((256 - (CheckSum And &HFF)) And &HFF).ToString("X2"))
+                    End If
+                    ByteCount = Math.Min(Math.Min(16, Memory.End_Addresses(block) - Address_32 + 1), &H10000 - (Address_32 And &HFFFF))
+                    CheckSum = ByteCount + ((Address_32 >> 8) And &HFF) + (Address_32 And &HFF)
+                    strLine = ":" & ByteCount.ToString("X2") & (Address_32 And &HFFFF).ToString("X4") & RECORD_DATA_RECORD
+                    For index As UInt32 = Address_32 To Address_32 + ByteCount - 1
+                        CheckSum += Memory.Buffer(index) And &HFF
+                        strLine &= (Memory.Buffer(index) And &HFF).ToString("X2")
+                    Next
+                    objWriter.WriteLine(strLine & ((256 - (CheckSum And &HFF)) And &HFF).ToString("X2"))
+                    Address_32 += ByteCount
+                Loop
+            Next
+            objWriter.WriteLine(":00000001FF")
+        Catch ex As Exception
+            Return True
+        End Try
+        Return False
     End Function
 
 End Module

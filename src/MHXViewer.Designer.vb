@@ -82,7 +82,6 @@ Partial Class MHXViewer
         'FájlToolStripMenuItem
         '
         Me.FájlToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MegnyitásMHX1ToolStripMenuItem, Me.MegnyitásMHX2ToolStripMenuItem, Me.MentésMHX1ToolStripMenuItem, Me.MentésMHX2ToolStripMenuItem})
-        Me.FájlToolStripMenuItem.Enabled = False
         Me.FájlToolStripMenuItem.Name = "FájlToolStripMenuItem"
         Me.FájlToolStripMenuItem.Size = New System.Drawing.Size(37, 20)
         Me.FájlToolStripMenuItem.Text = "Fájl"

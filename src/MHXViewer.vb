@@ -35,14 +35,22 @@ Public Class MHXViewer
     End Enum
 
     Private Sub BTN_Refresh_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BTN_Refresh.Click
+        Dim Source As DSP_Memory = Nothing
         Select Case MemorySource
             Case MemorySource_t.DSP_BUFFER
-
+                ' What the downloader read back from the board.
+                Source = MimeTia_Downloader.ReadOut_buffer
             Case MemorySource_t.SW_BUFFER
-
+                Source = SW_buffer
             Case Else
 
         End Select
+        ' Shown from the first block's start to the last block's end; an empty source shows nothing.
+        If Source IsNot Nothing AndAlso Source.Start_Addresses.Count > 0 Then
+            FillTextBoxFromMHX(RichTextBox1, Source, Source.Start_Addresses(0), Source.End_Addresses(Source.End_Addresses.Count - 1))
+        Else
+            RichTextBox1.Clear()
+        End If
     End Sub
 
     Public Sub FillTextBoxFromMHX(ByRef TextBox As RichTextBox, ByRef DSPMemory As DSP_Memory, ByVal StartAddress As UInt32, ByVal EndAddress As UInt32)

@@ -26,6 +26,18 @@ Module ProjectManager
             End If
         End If
 
+        If My.Computer.FileSystem.FileExists("Projects\Project_v1.0.0.xsd") = False Then
+            If CreateprojectSchema_v100() = True Then
+                MsgBox("Cannot create project schema")
+            End If
+        End If
+
+        ' A validating reader throws on any element the v1.1.0 schema lacks; ReadXml alone would
+        ' ignore it.
+        Dim ProjectReaderSettings As New XmlReaderSettings
+        ProjectReaderSettings.ValidationType = ValidationType.Schema
+        ProjectReaderSettings.Schemas.Add("", "Projects\Project_v1.1.0.xsd")
+
         ' The Projects folder must exist under the working directory, or GetFiles throws.
         Dim DirInfo As New DirectoryInfo("Projects")
 
@@ -37,7 +49,9 @@ Module ProjectManager
                     ' read schema 
                     TempDtTable.ReadXmlSchema("Projects\Project_v1.1.0.xsd")
                     ' read xml
-                    TempDtTable.ReadXml(FileInfo.FullName)
+                    Using ProjectReader As System.Xml.XmlReader = System.Xml.XmlReader.Create(FileInfo.FullName, ProjectReaderSettings)
+                        TempDtTable.ReadXml(ProjectReader)
+                    End Using
                     ' use file name as table name
                     TempDtTable.TableName = FileInfo.Name
                     ' add all available configs in our dataset
@@ -82,8 +96,11 @@ Module ProjectManager
                         ' Only row 0 of the old file is carried over. A file with no rows throws
                         ' here and ends in the catch below.
                         TempRow.Item("Project_name") = Project_v100.Rows(0).Item("Project_name")
-                        ' Fields new in v1.1.0 get fixed defaults: 16 for Addressable_size and
-                        ' True for API_required and SW_CRC_required. Other new columns stay empty.
+                        ' Fields new in v1.1.0 get fixed defaults: 16 for Addressable_size, True
+                        ' for API_required, SW_CRC_required, Downloader_required and BOOT_required,
+                        ' 32 for Address_size, the old fixed 5.5 s answer wait for both timeouts,
+                        ' False for ProgramWholeMemory and 57600 baud throughout. The old sector
+                        ' range is the only one, so it serves the program and the boot sectors.
                         TempRow.Item("Addressable_size") = 16
                         TempRow.Item("API_required") = True
                         TempRow.Item("API_start_address") = Project_v100.Rows(0).Item("API_start_address")
@@ -91,16 +108,30 @@ Module ProjectManager
                         TempRow.Item("API_file_name") = Project_v100.Rows(0).Item("cAPI_file_name")
                         TempRow.Item("BOOT_start_address") = Project_v100.Rows(0).Item("BOOT_start_address")
                         TempRow.Item("BOOT_end_address") = Project_v100.Rows(0).Item("BOOT_end_address")
-                        TempRow.Item("SW_SERIAL_address") = Project_v100.Rows(0).Item("SW_SERIAL_address")
+                        TempRow.Item("BOOT_serial_address") = Project_v100.Rows(0).Item("SW_SERIAL_address")
                         TempRow.Item("SW_start_address") = Project_v100.Rows(0).Item("SW_start_address")
                         TempRow.Item("SW_end_address") = Project_v100.Rows(0).Item("SW_end_address")
                         TempRow.Item("SW_CRC_required") = True
                         TempRow.Item("SW_CRC_address") = Project_v100.Rows(0).Item("SW_CRC_address")
                         TempRow.Item("Downloader_file_name") = Project_v100.Rows(0).Item("cDownloader_file_name")
-                        TempRow.Item("Clear_Sector_From") = Project_v100.Rows(0).Item("Clear_Sector_From")
-                        TempRow.Item("Clear_Sector_To") = Project_v100.Rows(0).Item("Clear_Sector_To")
+                        TempRow.Item("SW_Sector_From") = Project_v100.Rows(0).Item("Clear_Sector_From")
+                        TempRow.Item("SW_Sector_To") = Project_v100.Rows(0).Item("Clear_Sector_To")
+                        TempRow.Item("BOOT_Sector_From") = Project_v100.Rows(0).Item("Clear_Sector_From")
+                        TempRow.Item("BOOT_Sector_To") = Project_v100.Rows(0).Item("Clear_Sector_To")
+                        TempRow.Item("Address_size") = 32
+                        TempRow.Item("Command_timeout") = 5500
+                        TempRow.Item("Erase_timeout") = 5500
+                        TempRow.Item("ProgramWholeMemory") = False
+                        TempRow.Item("Downloader_required") = True
+                        TempRow.Item("BOOT_required") = True
+                        TempRow.Item("Downloader_BaudRate") = 57600
+                        TempRow.Item("API_BaudRate") = 57600
+                        TempRow.Item("BOOT_BaudRate") = 57600
+                        TempRow.Item("SW_BaudRate") = 57600
 
                         Project_v110.Rows.Add(TempRow)
+                        ' In a data set the table is written under the schema's root element.
+                        Call New DataSet().Tables.Add(Project_v110)
                         ' Overwrites the source file in place, and only after every field has been
                         ' copied, so an earlier failure leaves the old file untouched.
                         Project_v110.WriteXml(Path)

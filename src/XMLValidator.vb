@@ -23,8 +23,9 @@ Public Class XMLValidator
         Select Case e.Severity
 
             Case Xml.Schema.XmlSeverityType.Error
-
+                MsgBox("Error: " & e.Message)
             Case Xml.Schema.XmlSeverityType.Warning
+                MsgBox("Warning: " & e.Message)
 
         End Select
     End Sub
