@@ -218,10 +218,10 @@ Public Class MimeTia_Downloader
                     Download_State = DownloaderSteps.DL_CHECK_FILES
 
                 Case DownloaderSteps.DL_CHECK_FILES
-                    If Downloader_required = True AndAlso (Downloader_file_name = "" Or File.Exists("Projects\" & Downloader_file_name) = False) Then
+                    If Downloader_required = True AndAlso (Downloader_file_name = "" Or File.Exists(Path.Combine("Projects", Downloader_file_name)) = False) Then
                         Status_messages.Add("Downloader file not found!")
                         Download_State = DownloaderSteps.DL_IDLE
-                    ElseIf API_required = True AndAlso (API_file_name = "" Or File.Exists("Projects\" & API_file_name) = False) Then
+                    ElseIf API_required = True AndAlso (API_file_name = "" Or File.Exists(Path.Combine("Projects", API_file_name)) = False) Then
                         Status_messages.Add("API file not found!")
                         Download_State = DownloaderSteps.DL_IDLE
                     ElseIf SW_file_path = "" Or File.Exists(SW_file_path) = False Then
