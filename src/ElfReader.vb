@@ -499,7 +499,7 @@ Public Class ElfReader
                     ' The name runs from sh_name up to the next zero byte. With the table
                     ' "\0.text\0" and sh_name 1, EndOfField is 6 and the name is the 5 bytes
                     ' ".text".
-                    EndOfField = Array.IndexOf(SectionHeaderString, 0, SectionHeader(i).sh_name)
+                    EndOfField = Array.IndexOf(SectionHeaderString, CByte(0), CInt(SectionHeader(i).sh_name))
                     ' If EndOfField is below the start, the count is negative and GetString
                     ' throws. The whole read then fails in the outer Catch.
                     SectionHeader(i).name = Encoding.ASCII.GetString(SectionHeaderString, SectionHeader(i).sh_name, EndOfField - SectionHeader(i).sh_name)
@@ -551,7 +551,7 @@ Public Class ElfReader
                     Dim EndOfField As Integer 'store the position of the byte which marks the end of the field
                     ' An st_name of 0 points at the table's leading null byte and yields an empty
                     ' name.
-                    EndOfField = Array.IndexOf(stringTable, 0, SymbolTable(i).st_name)
+                    EndOfField = Array.IndexOf(stringTable, CByte(0), CInt(SymbolTable(i).st_name))
                     SymbolTable(i).name = Encoding.ASCII.GetString(stringTable, SymbolTable(i).st_name, EndOfField - SymbolTable(i).st_name)
                 Next
 
