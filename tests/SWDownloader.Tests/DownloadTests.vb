@@ -95,12 +95,7 @@ Public Class DownloadTests
         form.Program_Download()
 
         AssertInOrder({"Program sent!", "CRC written!", "Program readed successful!", "Done!"})
-        Assert.Equal(form.SW_buffer.Start_Addresses, form.ReadOut_buffer.Start_Addresses)
-        For block As Integer = 0 To form.SW_buffer.Start_Addresses.Count - 1
-            For address As UInt32 = form.SW_buffer.Start_Addresses(block) To form.SW_buffer.End_Addresses(block)
-                Assert.Equal(form.SW_buffer.Buffer(address), form.ReadOut_buffer.Buffer(address))
-            Next
-        Next
+        AssertSameImage(form.SW_buffer, form.ReadOut_buffer)
     End Sub
 
     <Fact>

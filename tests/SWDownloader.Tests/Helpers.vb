@@ -122,6 +122,19 @@ Public Module TestFiles
     End Function
 
     ''' <summary>
+    ''' Asserts that actual has expected's blocks and, in them, its words.
+    ''' </summary>
+    Public Sub AssertSameImage(ByVal expected As DSP_Memory, ByVal actual As DSP_Memory)
+        Assert.Equal(expected.Start_Addresses, actual.Start_Addresses)
+        Assert.Equal(expected.End_Addresses, actual.End_Addresses)
+        For block As Integer = 0 To expected.Start_Addresses.Count - 1
+            For address As UInt32 = expected.Start_Addresses(block) To expected.End_Addresses(block)
+                Assert.Equal(expected.Buffer(address), actual.Buffer(address))
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Asserts that the board holds every word of memory at its address.
     ''' </summary>
     Public Sub AssertHolds(ByVal board As DspStandIn.Board, ByVal memory As DSP_Memory)

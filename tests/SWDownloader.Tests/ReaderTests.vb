@@ -15,15 +15,8 @@ Public Class ReaderTests
         Dim other As New DSP_Memory
         Assert.False(MhxReader.Reader(New StreamReader("copy.mhx"), other))
 
-        For Each memory As DSP_Memory In {copy, other}
-            Assert.Equal(original.Start_Addresses, memory.Start_Addresses)
-            Assert.Equal(original.End_Addresses, memory.End_Addresses)
-            For block As Integer = 0 To original.Start_Addresses.Count - 1
-                For address As UInt32 = original.Start_Addresses(block) To original.End_Addresses(block)
-                    Assert.Equal(original.Buffer(address), memory.Buffer(address))
-                Next
-            Next
-        Next
+        AssertSameImage(original, copy)
+        AssertSameImage(original, other)
     End Sub
 
     <Fact>
@@ -48,14 +41,7 @@ Public Class ReaderTests
         Dim writer As New StreamWriter("copy.mcs")
         Assert.False(IntelHEXTool.IntelHEXTool_Writer(writer, original))
         writer.Close()
-        Dim copy As DSP_Memory = ReadMemory("copy.mcs")
-        Assert.Equal(original.Start_Addresses, copy.Start_Addresses)
-        Assert.Equal(original.End_Addresses, copy.End_Addresses)
-        For block As Integer = 0 To original.Start_Addresses.Count - 1
-            For address As UInt32 = original.Start_Addresses(block) To original.End_Addresses(block)
-                Assert.Equal(original.Buffer(address), copy.Buffer(address))
-            Next
-        Next
+        AssertSameImage(original, ReadMemory("copy.mcs"))
     End Sub
 
     <Fact>
