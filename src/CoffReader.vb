@@ -476,7 +476,7 @@ Public Class CoffReader
                         SubIndex = 0
                         Dimension = 0
                     End If
-                    ProcessArray(ElementCount, ElementSize, SubIndex, StartAddress, LocalBasicTypeString, LocalDerivedTypeString2, SubName, Dimension)
+                    ProcessArray(ElementCount, ElementSize, SubIndex, TmpFinalAddress, LocalBasicTypeString, LocalDerivedTypeString2, SubName, Dimension)
 
                     'Check if element is structure
                 ElseIf BasicTypeString = "STRUCT" Then
@@ -500,7 +500,8 @@ Public Class CoffReader
                     End With
                     Variables.Add(Variable)
                 End If
-                Index += 2
+                'A member is followed by its auxiliary entries, if it has any
+                Index += 1 + Symbols(Index).AuxiliaryEntriesNumber
             Loop While (Not Symbols(Index).StorageClass = 102)
         End If
 
@@ -534,7 +535,7 @@ Public Class CoffReader
                     Dim Variable As VariableStruct
                     With Variable
                         .Name = SubName
-                        .Address = StartAddress + ElementSize
+                        .Address = StartAddress
                         .Type = BasicTypeString & "*"
                         .Mask = 0
                     End With
@@ -592,7 +593,7 @@ Public Class CoffReader
                     Variables.Add(Variable)
 
                 End If
-                Index += 2
+                Index += 1 + Symbols(Index).AuxiliaryEntriesNumber
             Loop While (Not Symbols(Index).StorageClass = 102)
             ActiveTags.Remove(TagIndex)
             Return False
@@ -610,14 +611,18 @@ Public Class CoffReader
 
         'Check if file exists
         If System.IO.File.Exists(Path) Then
+            Dim objBinaryReader As System.IO.BinaryReader = Nothing
             Try
                 ActiveTags.Clear()
-                Dim objBinaryReader As System.IO.BinaryReader = New System.IO.BinaryReader(System.IO.File.OpenRead(Path))
+                objBinaryReader = New System.IO.BinaryReader(System.IO.File.OpenRead(Path))
 
                 'comment:
                 '   Read Coff File header
                 Dim FileHeader As FileHeaderStruct
-                ReadFileHeader(objBinaryReader, FileHeader)
+                If ReadFileHeader(objBinaryReader, FileHeader) Then
+                    objBinaryReader.Close()
+                    Return True
+                End If
 
                 'Check if there is optional file header and check the size.
                 If FileHeader.OptionalHeaderLength <> 0 Then
@@ -626,6 +631,7 @@ Public Class CoffReader
                         Dim OptionalFileHeader As OptionalFileHeaderStruct
                         ReadOptionalFileHeader(objBinaryReader, OptionalFileHeader)
                     Else
+                        objBinaryReader.Close()
                         MsgBox("Wrong optional file header length!")
                         Return True
                     End If
@@ -763,6 +769,7 @@ Public Class CoffReader
                 objBinaryReader.Close()
 
             Catch e As Exception
+                If objBinaryReader IsNot Nothing Then objBinaryReader.Close()
                 MsgBox("Error at coff file reading.")
                 Return True
             End Try

@@ -43,6 +43,7 @@ Public Class Connection
                 tcpClient = tcpclnt
                 networkStream = tcpClient.GetStream()
             Catch ex As Exception
+                tcpclnt.Close()
                 Return True
             End Try
         Else
@@ -119,7 +120,7 @@ Public Class Connection
                     ' ReDim replaces the caller's array with count + 1 elements, since VB sizes
                     ' arrays by upper bound, and earlier contents are lost.
                     ReDim buffer(count)
-                    serialPort.Read(buffer, offset, count)
+                    count = serialPort.Read(buffer, offset, count)
                 End If
             Catch ex As Exception
                 Return True

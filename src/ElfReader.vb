@@ -324,6 +324,7 @@ Public Class ElfReader
 
         Catch ex As Exception
             MsgBox("Error in Elf file header reading.")
+            Throw
         End Try
     End Function
 
@@ -360,6 +361,7 @@ Public Class ElfReader
 
         Catch ex As Exception
             MsgBox("Error in Elf file section header reading.")
+            Throw
         End Try
     End Function
 
@@ -449,9 +451,9 @@ Public Class ElfReader
     Public Function ReadElfFile(ByVal Path As String) As Boolean
 
         If IO.File.Exists(Path) Then
+            Dim objBinaryReader As System.IO.BinaryReader = Nothing
             Try
                 'Going to start reading from a file
-                Dim objBinaryReader As System.IO.BinaryReader
                 objBinaryReader = New System.IO.BinaryReader(System.IO.File.OpenRead(Path))
 
 
@@ -580,6 +582,8 @@ Public Class ElfReader
             Catch ex As Exception
                 MsgBox("Error at elf file reading.")
                 Return True
+            Finally
+                If objBinaryReader IsNot Nothing Then objBinaryReader.Close()
             End Try
 
         Else

@@ -1,7 +1,7 @@
 Public Class MHXTest
     Dim FLASH_Memory As New DSP_Memory
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        ReadFLASHFile("d:\sw280049boot.mhx", FLASH_Memory)
+        If ReadFLASHFile("d:\sw280049boot.mhx", FLASH_Memory) Then Return
         Dim writer As New IO.StreamWriter("D:\Test.mhx")
         MotorolaHEXTool.Writer(writer, FLASH_Memory)
         writer.Close()

@@ -108,7 +108,7 @@ Public Class MHXViewer
             ' A True result from Reader is handled as a failed read.
             If MotorolaHEXTool.Reader(objReader, SW_buffer) Then
                 SWLoaded = False
-                Status_messages.Add("Nem lehet megnyitni (" & SW_file_path & ")!")
+                Status_messages.Add("Nem lehet megnyitni (" & SW_Reader.FileName & ")!")
             Else
                 SWLoaded = True
                 Status_messages.Add("MHX fájl beolvasva!")

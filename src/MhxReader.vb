@@ -127,6 +127,7 @@ Module MhxReader
                                 end_address = address
                                 address = 0
                                 MsgBox("CRC error!!!")
+                                Reader = True
                                 Exit While
                             End If
                             state = WAIT_FOR_Sx_CHAR
@@ -137,7 +138,8 @@ Module MhxReader
             Memory.End_Addresses.Add(end_address - 1)
             objReader.Close()
         Catch exc As Exception
-            ' True signals a failure; a normal end returns the default False.
+            ' True signals a failure, as does a checksum error above; a normal end returns the
+            ' default False.
             Return True
         End Try
     End Function

@@ -184,7 +184,7 @@ Module MimeTiaProt
                 For j As UInt32 = act_addr To ending Step PACKAGE_SIZE
                     ' Full packages of 256 words, and the rest in the last one.
                     Dim count As UInt32 = ending - j + 1
-                    If j + PACKAGE_SIZE < ending Then count = PACKAGE_SIZE
+                    If j + PACKAGE_SIZE <= ending Then count = PACKAGE_SIZE
                     Dim data(count - 1) As UInt16
                     For cnt As UInt32 = 0 To count - 1
                         data(cnt) = Memory.Buffer(j + cnt)
@@ -250,10 +250,9 @@ Module MimeTiaProt
         push_datadle(CType((chksum >> 8) And &HFF, Byte))
 
         push_data(ETX)
-        ' True means failure. Or evaluates both sides, so the reply is still read after a failed
-        ' send. receive(0) is the first element of the reply array, which MSG_Handler leaves at
-        ' zero for a program packet.
-        Return send() Or (receive(0) <> 0)
+        ' True means failure. OrElse reads no reply after a failed send. receive(0) is the first
+        ' element of the reply array, which MSG_Handler leaves at zero for a program packet.
+        Return send() OrElse (receive(0) <> 0)
     End Function
 
     ''' <summary>
@@ -304,7 +303,7 @@ Module MimeTiaProt
         push_datadle(CType(chksum And &HFF, Byte))
         push_datadle(CType((chksum >> 8) And &HFF, Byte))
         push_data(ETX)
-        If send() Or (receive(0) <> 0) Then
+        If send() OrElse (receive(0) <> 0) Then
             Return True
         Else
             Return False

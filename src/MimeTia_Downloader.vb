@@ -101,14 +101,18 @@ Public Class MimeTia_Downloader
         ' "START". Both flag branches act the same way. The download starts only when the last
         ' argument is "START".
         If CommandLineArgs.Count <> 0 Then
+            ' Arguments left out read as empty text, so they fail their checks below.
+            Dim Given As New List(Of String)(CommandLineArgs)
+            Given.AddRange({"", "", "", "", "", ""})
+            CommandLineArgs = Given.AsReadOnly
             If Port_List.Items.Contains(CommandLineArgs(0).ToUpper) = True Then
                 Port_List.SelectedItem = CommandLineArgs(0).ToUpper
                 ' The "TCP/IP" entry is compared after ToUpper, so the argument is
                 ' case-insensitive.
                 If CommandLineArgs(0).ToUpper = "TCP/IP" Then
-                    If System.Net.IPAddress.Parse(CommandLineArgs(1).ToUpper).ToString <> "" Then
+                    If System.Net.IPAddress.TryParse(CommandLineArgs(1), Nothing) Then
                         IP_Address.Text = CommandLineArgs(1).ToUpper
-                        If CommandLineArgs(2).ToUpper > 0 And CommandLineArgs(2).ToUpper < 65535 Then
+                        If IsNumeric(CommandLineArgs(2)) AndAlso CommandLineArgs(2) > 0 AndAlso CommandLineArgs(2) < 65535 Then
                             IP_Port.Text = CommandLineArgs(2).ToUpper
                             If DSP_nr.Items.Contains(CommandLineArgs(3).ToUpper) = True Then
                                 DSP_nr.SelectedItem = CommandLineArgs(3).ToUpper
@@ -185,6 +189,8 @@ Public Class MimeTia_Downloader
             SerialNumber_text = SerialNumber.Text.ToString
             SWVERIFY_is_checked = CB_VerifyProgram.Checked
 
+            ' Set here, so a second click before the thread runs finds it.
+            Download_Running = True
             Program_Download_Thread = New Thread(AddressOf Program_Download)
             Program_Download_Thread.Start()
         Else
@@ -290,7 +296,8 @@ Public Class MimeTia_Downloader
                     Else
                         Status_messages.Add("Downloader sent!")
                         Thread.Sleep(1000)
-                        Download_State = DownloaderSteps.DL_READ_API
+                        ' As after the ping, a profile that needs no API goes on to erase.
+                        Download_State = If(API_required, DownloaderSteps.DL_READ_API, DownloaderSteps.DL_ERASE_FLASH)
                     End If
 
                 Case DownloaderSteps.DL_PING_DEVICE
@@ -314,9 +321,11 @@ Public Class MimeTia_Downloader
                         Exit Select
                     End If
 
-                    ' A ping status of 0 leads to a reboot and then the API. Either boot-running
-                    ' status leads straight to the API, and any other status skips the API and
-                    ' goes to erase. When no API is required, the flow always goes to erase.
+                    ' An unknown status closes the port. A ping status of 0 leads to a reboot and
+                    ' then the API. Either boot-running status leads straight to the API, and the
+                    ' FlashAPI status skips the API and goes to erase. When no API is required,
+                    ' the flow always goes to erase.
+                    If Download_State = DownloaderSteps.DL_CLOSE_COM_PORT Then Exit Select
                     If API_required = True Then
                         If DLPingStatus = 0 Then
                             Download_State = DownloaderSteps.DL_RESET_DSP1
@@ -506,19 +515,30 @@ Public Class MimeTia_Downloader
                     If SWVERIFY_is_checked Then
                         ReadOut_buffer.Clear_memory()
                         ' Reads back every block of SW_buffer, including any serial or CRC block
-                        ' added above, into a cleared ReadOut_buffer. The loop stops at the first
-                        ' read that returns True.
+                        ' added above, into a cleared ReadOut_buffer, and compares every word with
+                        ' SW_buffer. The loop stops at the first read that returns True.
                         For i = 0 To SW_buffer.Start_Addresses.Count - 1 Step 1
-                            If (DSP.Read_PRG(DSP_nr_text, ReadOut_buffer, SW_buffer.Start_Addresses(i), SW_buffer.End_Addresses(i))) Then Exit For
+                            If (DSP.Read_PRG(DSP_nr_text, ReadOut_buffer, SW_buffer.Start_Addresses(i), SW_buffer.End_Addresses(i))) Then Download_State = DownloaderSteps.DL_CLOSE_COM_PORT : Exit For
+                            For address As UInteger = SW_buffer.Start_Addresses(i) To SW_buffer.End_Addresses(i)
+                                If ReadOut_buffer.Buffer(address) <> SW_buffer.Buffer(address) Then Download_State = DownloaderSteps.DL_CLOSE_COM_PORT
+                            Next
                         Next
-                        Status_messages.Add("Program readed successful!")
-                        Dim objWriter As New System.IO.StreamWriter("D:\Test.mhx")
-                        MotorolaHEXTool.Writer(objWriter, ReadOut_buffer)
-                        objWriter.Close()
-                        Dim objWriter2 As New System.IO.StreamWriter("D:\Test2.mhx")
-                        MotorolaHEXTool.Writer(objWriter2, SW_buffer)
-                        objWriter2.Close()
-                        Download_State = DownloaderSteps.DL_RESET_DSP2
+                        If Download_State = DownloaderSteps.DL_CLOSE_COM_PORT Then
+                            Status_messages.Add("Error in program verifying!")
+                        Else
+                            Status_messages.Add("Program readed successful!")
+                            Download_State = DownloaderSteps.DL_RESET_DSP2
+                        End If
+                        Try
+                            Dim objWriter As New System.IO.StreamWriter("D:\Test.mhx")
+                            MotorolaHEXTool.Writer(objWriter, ReadOut_buffer)
+                            objWriter.Close()
+                            Dim objWriter2 As New System.IO.StreamWriter("D:\Test2.mhx")
+                            MotorolaHEXTool.Writer(objWriter2, SW_buffer)
+                            objWriter2.Close()
+                        Catch ex As Exception
+                            Status_messages.Add("Can't write the read back files!")
+                        End Try
 
                     Else
                         Download_State = DownloaderSteps.DL_RESET_DSP2
@@ -586,7 +606,8 @@ Public Class MimeTia_Downloader
     End Sub
 
     Private Sub IP_Port_TextChanged(sender As Object, e As EventArgs) Handles IP_Port.TextChanged
-        Port.IP_Port = Convert.ToInt32(CDec(IP_Port.Text.ToString))
+        ' Text that is no port number gives port 0, which no connection opens.
+        Integer.TryParse(IP_Port.Text, Port.IP_Port)
         If settings_loading = False Then Settings_save()
     End Sub
 
@@ -753,8 +774,9 @@ Public Class MimeTia_Downloader
 
 #Region "Send Program"
     ''' <summary>
-    ''' Only buffer blocks that lie wholly inside start_address..end_address are sent. A block that
-    ''' crosses either bound is skipped without any message. package_number is reset once per call,
+    ''' Only buffer blocks that lie wholly inside start_address..end_address are sent, or with
+    ''' ProgramWholeMemory the part of the whole buffer inside it. A block that crosses either bound
+    ''' is skipped without any message. package_number is reset once per call,
     ''' so packages are numbered one after another across every block sent in this call.
     ''' </summary>
     Public Function Send_PRG(ByVal start_address As UInteger, ByVal end_address As UInteger, ByVal Memory As DSP_Memory, ByVal Type As MUCIProtocol.DownloadType_t) As Boolean
@@ -763,11 +785,11 @@ Public Class MimeTia_Downloader
         Dim block_start_address As UInteger
         Dim block_end_address As UInteger
         ' Treats the buffer as one range, from the first block's start to the last block's end,
-        ' gaps included. This needs at least one block, and it expects the blocks to be stored in
-        ' ascending address order.
+        ' gaps included, cut to start_address..end_address. This needs at least one block, and it
+        ' expects the blocks to be stored in ascending address order.
         If ProgramWholeMemory = True Then
-            block_start_address = Memory.Start_Addresses(0)
-            block_end_address = Memory.End_Addresses(Memory.Start_Addresses.Count - 1)
+            block_start_address = Math.Max(Memory.Start_Addresses(0), start_address)
+            block_end_address = Math.Min(Memory.End_Addresses(Memory.Start_Addresses.Count - 1), end_address)
             If block_start_address >= start_address And block_end_address <= end_address AndAlso SendRange(block_start_address, block_end_address, Memory, Type) Then Return True
         Else
             For block_number As Integer = 0 To Memory.Start_Addresses.Count - 1 Step 1
@@ -780,10 +802,9 @@ Public Class MimeTia_Downloader
 
     ''' <summary>
     ''' Sends one address range in packages of PACKAGE_SIZE words, and only the last package may be
-    ''' shorter. If PACKAGE_SIZE is 4 and the range is 10 to 19, the packages are 10-13 (14 &lt;
-    ''' 19), 14-17 (18 &lt; 19) and then 18-19, which is 19 - 18 + 1 = 2 words. The test uses "&lt;"
-    ''' against end_address, so a range that ends exactly one past a full package still sends that
-    ''' last package through the shorter branch.
+    ''' shorter. If PACKAGE_SIZE is 4 and the range is 10 to 19, the packages are 10-13 (14 &lt;=
+    ''' 19), 14-17 (18 &lt;= 19) and then 18-19, which is 19 - 18 + 1 = 2 words. A range of 10 to
+    ''' 14 gives 10-13 and then 14-14.
     ''' </summary>
     Public Function SendRange(ByVal start_address As UInteger, ByVal end_address As UInteger, ByVal Memory As DSP_Memory, ByVal Type As MUCIProtocol.DownloadType_t) As Boolean
         Dim current_addr = start_address
@@ -792,7 +813,7 @@ Public Class MimeTia_Downloader
         Dim next_address As UInteger = PACKAGE_SIZE
 
         Do While current_addr <= SendBlock_end_address
-            If current_addr + PACKAGE_SIZE < end_address Then
+            If current_addr + PACKAGE_SIZE <= end_address Then
                 ' ReDim x(n) makes n + 1 elements, so Data_part has one spare slot. The word count
                 ' passed to DSP.Send_PRG is what gives the length, not the array size.
                 ReDim Data_part(PACKAGE_SIZE)

@@ -17,8 +17,8 @@ Module MotorolaHEXTool
     Private Const WRITE_ROW_WIDTH As Integer = 15
 
     ''' <summary>
-    ''' Returns True only when an exception is thrown. Consecutive records are merged into one
-    ''' block, stored as a Start/End address pair with an inclusive end.
+    ''' Returns True when an exception is thrown or a record's checksum is wrong. Consecutive
+    ''' records are merged into one block, stored as a Start/End address pair with an inclusive end.
     ''' </summary>
     Public Function Reader(ByVal objReader As System.IO.StreamReader, ByVal Memory As DSP_Memory) As Boolean
         Dim actual_substring, actual_text As String
@@ -136,6 +136,7 @@ Module MotorolaHEXTool
                                 end_address = useful_slot
                                 useful_slot = 0
                                 MsgBox("CRC error!!!")
+                                Reader = True
                                 ' Reading stops here, but the last block is still closed below.
                                 Exit While
                             End If
@@ -147,9 +148,10 @@ Module MotorolaHEXTool
             Memory.End_Addresses.Add(end_address - 1)
             objReader.Close()
         Catch ex As Exception
+            objReader.Close()
             Return True
         End Try
-        Return False
+        Return Reader
     End Function
 
     ''' <summary>

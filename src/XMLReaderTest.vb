@@ -28,7 +28,7 @@ Public Class XMLReaderTest
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim Reader As New XMLReader()
 
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Return
 
         Reader.WriteXMLFile(SaveFileDialog1.FileName)
     End Sub

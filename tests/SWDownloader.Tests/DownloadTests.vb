@@ -81,6 +81,16 @@ Public Class DownloadTests
         AssertHolds(board, ReadMemory("boot.mhx"))
         Assert.Equal(&H5678US, board.Flash(4161406UI))
         Assert.Equal(&H1234US, board.Flash(4161407UI))
+
+        ' A profile that needs no API goes from the downloader straight to the erase.
+        File.WriteAllText("Projects/noapi.xml", File.ReadAllText("jumper.xml").Replace("JUMPER", "NOAPI").Replace("<API_required>True", "<API_required>False").Replace(">api.mhx<", "><"))
+        board = StartStandIn(port)
+        form = Prepare("NOAPI", port, "boot.mhx", "1")
+        BOOTJUMPER_is_checked = True
+        form.Program_Download()
+        BOOTJUMPER_is_checked = False
+        AssertInOrder({"Downloader sent!", "Flash sector 0 erased!", "Program sent!", "Serial written!", "Done!", "Port closed!"})
+        Assert.DoesNotContain("API file readed!", Status_messages.Cast(Of String))
     End Sub
 
     <Fact>
@@ -96,6 +106,80 @@ Public Class DownloadTests
 
         AssertInOrder({"Program sent!", "CRC written!", "Program readed successful!", "Done!"})
         AssertSameImage(form.SW_buffer, form.ReadOut_buffer)
+
+        ' Where the copies can't be written the download still ends and can run again.
+        NewFolder()
+        form = Prepare("TMS320F28069", port, "prog.mhx", "")
+        SWVERIFY_is_checked = True
+        form.Program_Download()
+        AssertInOrder({"Program readed successful!", "Can't write the read back files!", "Done!", "Port closed!"})
+        Assert.False(Download_Running)
+
+        ' A file outside the profile's program range is not sent, so the flash differs from it.
+        form = Prepare("TMS320F28069", port, "boot.mhx", "")
+        SWVERIFY_is_checked = True
+        form.Program_Download()
+        AssertInOrder({"Program sent!", "Error in program verifying!", "Port closed!"})
+        Assert.DoesNotContain("Done!", Status_messages.Cast(Of String))
+    End Sub
+
+    <Fact>
+    Public Sub WholeMemoryProfileSendsTheGapAndTheChecksumWord()
+        NewFolder()
+        File.WriteAllText("Projects/whole.xml", File.ReadAllText("Projects/sw28069.xml").Replace("TMS320F28069", "WHOLE").Replace("<ProgramWholeMemory>False", "<ProgramWholeMemory>True"))
+        Dim memory As New DSP_Memory
+        memory.Buffer(&H3D8000UI) = 1
+        memory.Buffer(&H3D8003UI) = 2
+        memory.Start_Addresses.AddRange({&H3D8000UI, &H3D8003UI})
+        memory.End_Addresses.AddRange({&H3D8000UI, &H3D8003UI})
+        Dim writer As New StreamWriter("whole.mhx")
+        MotorolaHEXTool.Writer(writer, memory)
+        writer.Close()
+        Dim port As Integer
+        Dim board As DspStandIn.Board = StartStandIn(port)
+        Prepare("WHOLE", port, "whole.mhx", "").Program_Download()
+
+        Assert.Equal(&HFFFFUS, board.Flash(&H3D8001UI))
+        memory.SW_start_address = 4030464
+        memory.SW_end_address = 4145150
+        memory.Calculate_CRC()
+        Assert.True(board.Flash.ContainsKey(4145151UI), "no checksum word")
+        Assert.Equal(memory.FlashCRC, board.Flash(4145151UI))
+    End Sub
+
+    <Fact>
+    Public Sub PackagesHoldAtMostAPackageAndAnUnansweredOneFails()
+        NewFolder()
+        Dim port As Integer
+        Dim board As DspStandIn.Board = StartStandIn(port)
+        Dim form As MimeTia_Downloader = Prepare("TMS320F28069", port, "prog.mhx", "")
+        ' One block of a package and one word.
+        Dim memory As New DSP_Memory
+        For address As UInt32 = &H3D8000UI To &H3D8000UI + MimeTiaProt.PACKAGE_SIZE
+            memory.Buffer(address) = CUShort(address And &HFFFF)
+        Next
+        memory.Start_Addresses.Add(&H3D8000UI)
+        memory.End_Addresses.Add(&H3D8000UI + MimeTiaProt.PACKAGE_SIZE)
+        DSP.Set_DSP_Address(0)
+        DSP.Set_Timeout(2000)
+        Assert.False(GlobalVariables.Port.open())
+        Try
+            Assert.False(form.Send_PRG(&H3D8000UI, &H3F3FFEUI, memory, MUCIProtocol.DownloadType_t.DLT_SW_SEND))
+            Assert.False(MimeTiaProt.Send_PRG_boot(memory, 0, MimeTiaProt.DL_type.Block))
+        Finally
+            GlobalVariables.Port.close()
+        End Try
+        Assert.Equal({"BOOT_PRGM: 256 words at 0x3D8000", "BOOT_PRGM: 1 words at 0x3D8100", "BOOT_SEND_API: 256 words at 0x3D8000", "BOOT_SEND_API: 1 words at 0x3D8100"}, board.Log.Where(Function(line) line.Contains(" words at ")))
+        AssertHolds(board, memory)
+
+        Dim silent As New TcpListener(IPAddress.Loopback, 0)
+        silent.Start()
+        GlobalVariables.Port.IP_Port = CType(silent.LocalEndpoint, IPEndPoint).Port
+        Assert.False(GlobalVariables.Port.open())
+        DSP.Set_Timeout(300)
+        Assert.True(form.Send_PRG(&H3D8000UI, &H3F3FFEUI, memory, MUCIProtocol.DownloadType_t.DLT_SW_SEND))
+        GlobalVariables.Port.close()
+        silent.Stop()
     End Sub
 
     <Fact>
@@ -111,5 +195,36 @@ Public Class DownloadTests
         Status_messages.Clear()
         form.Program_Download()
         AssertInOrder({"Error in port opening!", "--== Downloading Ended @! ==--"})
+
+        ' A board in a state the ping does not know is left alone.
+        Dim port As Integer
+        Dim board As DspStandIn.Board = StartStandIn(port)
+        board.State = 7
+        form = Prepare("TMS320F28069", port, "prog.mhx", "")
+        form.Program_Download()
+        AssertInOrder({"Ping DSP: Unknown state!", "Port closed!"})
+        Assert.DoesNotContain(board.Log, Function(line) line.StartsWith("BOOT_CLR_SECT"))
+    End Sub
+
+    <Fact>
+    Public Sub CommandLineWithABadOrMissingArgumentShowsItsMessage()
+        NewFolder()
+        For Each run As Tuple(Of String(), String) In {Tuple.Create({"TCP/IP", "300.1.2.3"}, "Wrong IP address!"),
+                                                      Tuple.Create({"TCP/IP", "127.0.0.1"}, "Wrong Port number!"),
+                                                      Tuple.Create({"COM6"}, "Invalid DSP number in command parameter!")}
+            ProjectManager.ProjectStore.Tables.Clear()
+            Dim form As New MimeTia_Downloader
+            form.Port_List.Items.Add("COM6")
+            GetType(MimeTia_Downloader).GetField("CommandLineArgs", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, Array.AsReadOnly(run.Item1))
+            Using dialogs As New DialogHelper
+                form.Show()
+                Assert.Equal({run.Item2}, dialogs.Texts)
+            End Using
+            ' A cleared port field is no number.
+            form.IP_Port.Text = ""
+            form.Close()
+            ' Back to the start value, which the other tests' settings calls rely on.
+            settings_loading = True
+        Next
     End Sub
 End Class

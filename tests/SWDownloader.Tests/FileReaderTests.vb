@@ -21,7 +21,7 @@ Public Class FileReaderTests
         Dim coff As New List(Of Byte)
         Dim header(21) As Byte
         BitConverter.GetBytes(22UI).CopyTo(header, 8)
-        BitConverter.GetBytes(13UI).CopyTo(header, 12)
+        BitConverter.GetBytes(33UI).CopyTo(header, 12)
         coff.AddRange(header)
         coff.AddRange(Entry("_counter", &H8000, &HD, 2, 0))
         coff.AddRange(Entry("_table", &H8010, &H3D, 2, 1))
@@ -36,13 +36,39 @@ Public Class FileReaderTests
         coff.AddRange(Entry("", 0, 0, 0, 0))
         coff.AddRange(Entry(".eos", 0, 0, 102, 1))
         coff.AddRange(Entry("", 0, 0, 0, 0))
+        ' A structure whose first member has no auxiliary entry and whose array member lies one
+        ' word in, then a union of an array, a pointer and a member with no auxiliary entry.
+        coff.AddRange(Entry("_config", &H8040, 8, 2, 1))
+        coff.AddRange(Entry("", 0, 0, 0, 0, 15))
+        coff.AddRange(Entry(".cfg", 0, 8, 10, 1))
+        coff.AddRange(Entry("", 0, 0, 0, 0))
+        coff.AddRange(Entry("_flag", 0, &HD, 8, 0))
+        coff.AddRange(Entry("_list", 16, &H3D, 8, 1))
+        coff.AddRange(Entry("", 2, 0, 0, 0, 0, 32))
+        coff.AddRange(Entry(".eos", 0, 0, 102, 1))
+        coff.AddRange(Entry("", 0, 0, 0, 0))
+        coff.AddRange(Entry("_shared", &H8050, 9, 2, 1))
+        coff.AddRange(Entry("", 0, 0, 0, 0, 24))
+        coff.AddRange(Entry(".shr", 0, 9, 12, 1))
+        coff.AddRange(Entry("", 0, 0, 0, 0))
+        coff.AddRange(Entry("_raw", 0, &H3D, 11, 1))
+        coff.AddRange(Entry("", 2, 0, 0, 0, 0, 32))
+        coff.AddRange(Entry("_ptr", 0, &H1D, 11, 1))
+        coff.AddRange(Entry("", 0, 0, 0, 0))
+        coff.AddRange(Entry("_word", 0, &HD, 11, 0))
+        coff.AddRange(Entry(".eos", 0, 0, 102, 1))
+        coff.AddRange(Entry("", 0, 0, 0, 0))
         File.WriteAllBytes("small.out", coff.ToArray())
 
         Dim reader As New CoffReader
-        Assert.False(reader.ReadCoffFile("small.out"))
+        Using dialogs As New DialogHelper
+            Assert.False(reader.ReadCoffFile("small.out"))
+            Assert.Empty(dialogs.Texts)
+        End Using
         Dim found As List(Of String) = reader.Variables.Select(Function(v) v.Name & "@" & Hex(v.Address) & ":" & v.Type).ToList()
         Assert.Equal({"counter@8000:U16", "table[0]@8010:U16", "table[1]@8011:U16", "table[2]@8012:U16", "table[3]@8013:U16",
-                      "status.mode@8020:U16", "status.speed@8022:S32"}, found)
+                      "status.mode@8020:U16", "status.speed@8022:S32", "config.flag@8040:U16", "config.list[0]@8041:U16", "config.list[1]@8042:U16",
+                      "shared.raw[0]@8050:U16", "shared.raw[1]@8051:U16", "shared.ptr@8050:U16*", "shared.word@8050:U16"}, found)
     End Sub
 
     <Fact>
@@ -90,6 +116,44 @@ Public Class FileReaderTests
         Dim reader As New XMLReader
         Assert.False(reader.ReadXMLFile("variables.xml"))
         Assert.Equal({"Alma@0:U16", "Korte@1:U16"}, reader.Variables.Select(Function(v) v.Name & "@" & v.Address & ":" & v.Type))
+    End Sub
+
+    <Fact>
+    Public Sub ToolFormsLeaveACancelledOrUnreadableFileAlone()
+        NewFolder()
+        File.WriteAllText("bad.mcs", "x0" & vbCrLf)
+        Dim intel As New IntelHEXTest
+        intel.Show()
+        Using dialogs As New DialogHelper
+            intel.Button1.PerformClick()
+        End Using
+        Using dialogs As New DialogHelper(Path.GetFullPath("bad.mcs"))
+            intel.Button1.PerformClick()
+            Assert.Equal({"Not valid row start: x"}, dialogs.Texts)
+        End Using
+        intel.Close()
+
+        File.WriteAllText("kept.xml", "kept")
+        Dim xml As New XMLReaderTest
+        xml.Show()
+        xml.SaveFileDialog1.FileName = Path.GetFullPath("kept.xml")
+        Using dialogs As New DialogHelper
+            xml.Button2.PerformClick()
+            Assert.Empty(dialogs.Texts)
+        End Using
+        Assert.Equal("kept", File.ReadAllText("kept.xml"))
+        xml.Close()
+
+        ' MHXTest copies d:\sw280049boot.mhx to D:\Test.mhx; Mono keeps both in a folder "d:".
+        Directory.CreateDirectory("d:")
+        File.WriteAllText("d:/sw280049boot.mhx", File.ReadAllText("prog.mhx").Replace("4A4B37", "4A4B38"))
+        Dim mhx As New MHXTest
+        mhx.Show()
+        Using dialogs As New DialogHelper
+            mhx.Button1.PerformClick()
+        End Using
+        Assert.False(File.Exists("d:/Test.mhx"))
+        mhx.Close()
     End Sub
 
     <Fact>

@@ -3,7 +3,7 @@
 
 ''' <summary>
 ''' Closes every message box the code under test opens and keeps its text; answers a file dialog
-''' by typing FileToOpen and pressing Open, as a user would.
+''' by typing FileToOpen and pressing Open, as a user would, or with no file by pressing Cancel.
 ''' </summary>
 Public Class DialogHelper
     Implements IDisposable
@@ -12,12 +12,12 @@ Public Class DialogHelper
     Private ReadOnly FileToOpen As String
     Private ReadOnly Handled As New HashSet(Of Form)
     Private Running As Boolean = True
+    Private ReadOnly Worker As New Threading.Thread(AddressOf Watch)
 
     Public Sub New(Optional ByVal fileToOpen As String = Nothing)
         Me.FileToOpen = fileToOpen
-        Dim worker As New Threading.Thread(AddressOf Watch)
-        worker.IsBackground = True
-        worker.Start()
+        Worker.IsBackground = True
+        Worker.Start()
     End Sub
 
     Private Sub Watch()
@@ -54,6 +54,10 @@ Public Class DialogHelper
                 pending.Push(child)
             Next
         Loop
+        If FileToOpen Is Nothing Then
+            CType(controls.First(Function(c) TypeOf c Is Button AndAlso c.Text = "Cancel"), Button).PerformClick()
+            Return
+        End If
         controls.First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = FileToOpen
         CType(controls.First(Function(c) TypeOf c Is Button AndAlso c.Text = "Open"), Button).PerformClick()
     End Sub
@@ -64,8 +68,12 @@ Public Class DialogHelper
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' Returns once the watcher has stopped, so it takes no message box of the next helper's.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Running = False
+        Worker.Join()
     End Sub
 End Class
 

@@ -17,6 +17,14 @@ Public Class ReaderTests
 
         AssertSameImage(original, copy)
         AssertSameImage(original, other)
+
+        ' A record whose checksum is wrong fails the read.
+        File.WriteAllText("bad.mhx", File.ReadAllText("prog.mhx").Replace("4A4B37", "4A4B38"))
+        Using dialogs As New DialogHelper
+            Assert.True(MotorolaHEXTool.Reader(New StreamReader("bad.mhx"), New DSP_Memory))
+            Assert.True(MhxReader.Reader(New StreamReader("bad.mhx"), New DSP_Memory))
+            Assert.Equal({"CRC error!!!", "CRC error!!!"}, dialogs.Texts)
+        End Using
     End Sub
 
     <Fact>
