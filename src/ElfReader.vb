@@ -283,8 +283,8 @@ Public Class ElfReader
 #Region "Read Header Functions"
 
     ''' <summary>
-    ''' Expects the stream at offset 0. Exceptions are shown and swallowed, so the caller carries on
-    ''' with whatever fields were set before the failure.
+    ''' Expects the stream at offset 0. Exceptions are shown and thrown on, so ReadElfFile's Catch
+    ''' ends the read.
     ''' </summary>
     Private Function ReadFileHeader(ByVal objBinaryReader As System.IO.BinaryReader, ByRef FileHeader As Elf32_Ehdr) As Boolean
         Try

@@ -776,8 +776,8 @@ Public Class MimeTia_Downloader
     ''' <summary>
     ''' Only buffer blocks that lie wholly inside start_address..end_address are sent, or with
     ''' ProgramWholeMemory the part of the whole buffer inside it. A block that crosses either bound
-    ''' is skipped without any message. package_number is reset once per call,
-    ''' so packages are numbered one after another across every block sent in this call.
+    ''' is skipped without any message. package_number is reset once per call, so packages are
+    ''' numbered one after another across every block sent in this call.
     ''' </summary>
     Public Function Send_PRG(ByVal start_address As UInteger, ByVal end_address As UInteger, ByVal Memory As DSP_Memory, ByVal Type As MUCIProtocol.DownloadType_t) As Boolean
         ' Package numbering restarts at 0 for each call.

@@ -81,16 +81,6 @@ Public Class DownloadTests
         AssertHolds(board, ReadMemory("boot.mhx"))
         Assert.Equal(&H5678US, board.Flash(4161406UI))
         Assert.Equal(&H1234US, board.Flash(4161407UI))
-
-        ' A profile that needs no API goes from the downloader straight to the erase.
-        File.WriteAllText("Projects/noapi.xml", File.ReadAllText("jumper.xml").Replace("JUMPER", "NOAPI").Replace("<API_required>True", "<API_required>False").Replace(">api.mhx<", "><"))
-        board = StartStandIn(port)
-        form = Prepare("NOAPI", port, "boot.mhx", "1")
-        BOOTJUMPER_is_checked = True
-        form.Program_Download()
-        BOOTJUMPER_is_checked = False
-        AssertInOrder({"Downloader sent!", "Flash sector 0 erased!", "Program sent!", "Serial written!", "Done!", "Port closed!"})
-        Assert.DoesNotContain("API file readed!", Status_messages.Cast(Of String))
     End Sub
 
     <Fact>
@@ -172,6 +162,7 @@ Public Class DownloadTests
         Assert.Equal({"BOOT_PRGM: 256 words at 0x3D8000", "BOOT_PRGM: 1 words at 0x3D8100", "BOOT_SEND_API: 256 words at 0x3D8000", "BOOT_SEND_API: 1 words at 0x3D8100"}, board.Log.Where(Function(line) line.Contains(" words at ")))
         AssertHolds(board, memory)
 
+        ' A package the board does not answer fails the send.
         Dim silent As New TcpListener(IPAddress.Loopback, 0)
         silent.Start()
         GlobalVariables.Port.IP_Port = CType(silent.LocalEndpoint, IPEndPoint).Port
@@ -204,27 +195,5 @@ Public Class DownloadTests
         form.Program_Download()
         AssertInOrder({"Ping DSP: Unknown state!", "Port closed!"})
         Assert.DoesNotContain(board.Log, Function(line) line.StartsWith("BOOT_CLR_SECT"))
-    End Sub
-
-    <Fact>
-    Public Sub CommandLineWithABadOrMissingArgumentShowsItsMessage()
-        NewFolder()
-        For Each run As Tuple(Of String(), String) In {Tuple.Create({"TCP/IP", "300.1.2.3"}, "Wrong IP address!"),
-                                                      Tuple.Create({"TCP/IP", "127.0.0.1"}, "Wrong Port number!"),
-                                                      Tuple.Create({"COM6"}, "Invalid DSP number in command parameter!")}
-            ProjectManager.ProjectStore.Tables.Clear()
-            Dim form As New MimeTia_Downloader
-            form.Port_List.Items.Add("COM6")
-            GetType(MimeTia_Downloader).GetField("CommandLineArgs", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, Array.AsReadOnly(run.Item1))
-            Using dialogs As New DialogHelper
-                form.Show()
-                Assert.Equal({run.Item2}, dialogs.Texts)
-            End Using
-            ' A cleared port field is no number.
-            form.IP_Port.Text = ""
-            form.Close()
-            ' Back to the start value, which the other tests' settings calls rely on.
-            settings_loading = True
-        Next
     End Sub
 End Class

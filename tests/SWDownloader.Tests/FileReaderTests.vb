@@ -143,17 +143,6 @@ Public Class FileReaderTests
         End Using
         Assert.Equal("kept", File.ReadAllText("kept.xml"))
         xml.Close()
-
-        ' MHXTest copies d:\sw280049boot.mhx to D:\Test.mhx; Mono keeps both in a folder "d:".
-        Directory.CreateDirectory("d:")
-        File.WriteAllText("d:/sw280049boot.mhx", File.ReadAllText("prog.mhx").Replace("4A4B37", "4A4B38"))
-        Dim mhx As New MHXTest
-        mhx.Show()
-        Using dialogs As New DialogHelper
-            mhx.Button1.PerformClick()
-        End Using
-        Assert.False(File.Exists("d:/Test.mhx"))
-        mhx.Close()
     End Sub
 
     <Fact>

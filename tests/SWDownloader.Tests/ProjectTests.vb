@@ -80,5 +80,9 @@ Public Class ProjectTests
         Assert.Equal("2000", form.IP_Port.Text)
         Assert.Equal("3", form.DSP_nr.SelectedItem)
         Assert.Equal("prog.mhx", form.SW_file.Text)
+
+        ' A cleared port field is no number.
+        form.IP_Port.Text = ""
+        Assert.Equal(0, GlobalVariables.Port.IP_Port)
     End Sub
 End Class
