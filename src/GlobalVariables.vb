@@ -6,10 +6,10 @@ Module GlobalVariables
     Public DSP As New MUCIProtocol
     Public Status_messages As New ArrayList
     Public Download_State As DownloaderSteps
-    Public BOOTJUMPER_is_checked As [Boolean] = False
-    Public BOOT_is_checked As [Boolean] = False
-    Public SWVERIFY_is_checked As [Boolean] = False
-    Public Download_Running As [Boolean] = False
+    Public BOOTJUMPER_is_checked As Boolean = False
+    Public BOOT_is_checked As Boolean = False
+    Public SWVERIFY_is_checked As Boolean = False
+    Public Download_Running As Boolean = False
     Public SW_file_path As String
     Public DSP_nr_text As String
     Public SerialNumber_text As String

@@ -26,16 +26,16 @@ Module IntelHEXTool
         Dim Address_32 As UInt32
         Dim Extended_Address As UInt32
         Dim Prev_Length As UInt32
-        Dim RecordType As [Byte]
+        Dim RecordType As Byte
         Dim States As Integer = STATE_GET_STARTCHAR
-        Dim strLine As [String]
+        Dim strLine As String
         Dim NumBytesToRead As UInt16 = 1
-        Dim strCharacter As [String]
+        Dim strCharacter As String
         Dim ByteCount As UInt16 = 0
         Dim FullLine As UInt16
-        Dim RecordData As [Byte]
+        Dim RecordData As Byte
         Dim CheckSum As UInt32
-        Dim firstTime As [Boolean] = True
+        Dim firstTime As Boolean = True
         Dim Line_no As UInt32 = 0
         Try
 
@@ -194,7 +194,7 @@ Module IntelHEXTool
         Dim Address_32 As UInt32
         Dim ByteCount As UInt32
         Dim CheckSum As UInt32
-        Dim strLine As [String]
+        Dim strLine As String
         Try
             For block As Integer = 0 To Memory.Start_Addresses.Count - 1
                 Address_32 = Memory.Start_Addresses(block)

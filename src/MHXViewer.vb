@@ -25,13 +25,13 @@ Public Class MHXViewer
     Private MemorySource As MemorySource_t = MemorySource_t.DSP_BUFFER
 
     Public Enum ViewFormat_t
-        [HEX] = 0
-        [DEC] = 1
+        HEX = 0
+        DEC = 1
     End Enum
 
     Public Enum MemorySource_t
-        [SW_BUFFER] = 0
-        [DSP_BUFFER] = 1
+        SW_BUFFER = 0
+        DSP_BUFFER = 1
     End Enum
 
     Private Sub BTN_Refresh_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BTN_Refresh.Click
