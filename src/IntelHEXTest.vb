@@ -3,7 +3,7 @@ Public Class IntelHEXTest
         Dim FLASH_Memory As New DSP_Memory
 
         If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Return
-        Dim reader As New IO.StreamReader(OpenFileDialog1.FileName.ToString)
+        Dim reader As New IO.StreamReader(OpenFileDialog1.FileName)
         Dim Failed As Boolean = IntelHEXTool.IntelHEXTool_Reader(reader, FLASH_Memory)
         reader.Close()
         ' The reader has shown why it failed.

@@ -52,7 +52,7 @@ Module IntelHEXTool
                         Case STATE_GET_STARTCHAR
                             ' ascii : 
                             If (":" <> strCharacter) Then
-                                MsgBox("Not valid row start: " & strCharacter.ToString)
+                                MsgBox("Not valid row start: " & strCharacter)
                                 Return True
                             End If
                             NumBytesToRead = 2

@@ -104,7 +104,7 @@ Public Class MHXViewer
         SW_Reader.ShowDialog()
 
         If SW_Reader.FileName <> "" Then
-            objReader = New StreamReader(SW_Reader.FileName.ToString)
+            objReader = New StreamReader(SW_Reader.FileName)
             ' A True result from Reader is handled as a failed read.
             If MotorolaHEXTool.Reader(objReader, SW_buffer) Then
                 SWLoaded = False

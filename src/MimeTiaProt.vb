@@ -158,7 +158,7 @@ Module MimeTiaProt
         Dim sbyte2 As Byte = CType(chksum And &HFF, Byte)
         Dim ui As Byte = 0
 
-        ui = sbyte2 Xor CType(data, Byte)
+        ui = sbyte2 Xor data
         sbyte2 = sbyte1 Xor auchCRCHi(ui)
         sbyte1 = auchCRCLo(ui)
         chksum = sbyte1 * 256 + sbyte2
@@ -176,8 +176,8 @@ Module MimeTiaProt
         Dim packnumber As UInt32 = 0
 
         For i As Integer = 0 To Memory.Start_Addresses.Count - 1
-            Dim act_addr As UInt32 = CType(Memory.Start_Addresses(i), UInt32)
-            ending = CType(Memory.End_Addresses(i), UInt32)
+            Dim act_addr As UInt32 = Memory.Start_Addresses(i)
+            ending = Memory.End_Addresses(i)
 
             ' A segment starting below offset is skipped whole, not trimmed.
             If act_addr >= offset Then
@@ -245,7 +245,7 @@ Module MimeTiaProt
         ' Copy the checksum before appending it. push_datadle keeps feeding MimeTia_chksum, so
         ' reading it after the first byte would send a different value. The low byte goes first,
         ' which is the order the receiver's zero check relies on.
-        Dim chksum As UInt32 = CType(MimeTia_chksum, UInt32)
+        Dim chksum As UInt32 = MimeTia_chksum
         push_datadle(CType(chksum And &HFF, Byte))
         push_datadle(CType((chksum >> 8) And &HFF, Byte))
 
@@ -266,9 +266,9 @@ Module MimeTiaProt
         push_datadle(CType(DSP_nr And &HFF, Byte))
         push_datadle(BOOT_RD_FLASH)
         ' Packet number 0, then length 0006: four address bytes and two count bytes.
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(6, Byte))
+        push_datadle(0)
+        push_datadle(0)
+        push_datadle(6)
         push_datadle(CType((address >> 24) And &HFF, Byte))
         push_datadle(CType((address >> 16) And &HFF, Byte))
         push_datadle(CType((address >> 8) And &HFF, Byte))
@@ -293,9 +293,9 @@ Module MimeTiaProt
         push_datadle(CType(DSP_nr And &HFF, Byte))
         push_datadle(BOOT_CLR_SECT)
         ' Packet number 0, then length 0001: one payload byte, the sector number.
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(1, Byte))
+        push_datadle(0)
+        push_datadle(0)
+        push_datadle(1)
         push_datadle(CType(sector And &HFF, Byte))
 
         ' Captured before appending, for the same reason as in Send_PRG.
@@ -318,9 +318,9 @@ Module MimeTiaProt
         push_datadle(CType(DSP_nr And &HFF, Byte))
         push_datadle(MON_PING)
         ' Packet number 0 and length 0: no payload.
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
+        push_datadle(0)
+        push_datadle(0)
+        push_datadle(0)
 
         Dim chksum As UInt32 = MimeTia_chksum
         push_datadle(CType(chksum And &HFF, Byte))
@@ -341,9 +341,9 @@ Module MimeTiaProt
         push_data(STX)
         push_datadle(CType(DSP_nr And &HFF, Byte))
         push_datadle(MON_REBOOT)
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
+        push_datadle(0)
+        push_datadle(0)
+        push_datadle(0)
 
         Dim chksum As UInt32 = MimeTia_chksum
         push_datadle(CType(chksum And &HFF, Byte))
@@ -364,9 +364,9 @@ Module MimeTiaProt
         push_datadle(CType(DSP_nr, Byte))
         push_datadle(BOOT_SEND_API)
 
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
-        push_datadle(CType(0, Byte))
+        push_datadle(0)
+        push_datadle(0)
+        push_datadle(0)
 
         Dim chksum As UInt32 = MimeTia_chksum
         push_datadle(CType(chksum And &HFF, Byte))
@@ -390,7 +390,7 @@ Module MimeTiaProt
         push_data(STX)
         push_datadle(CType(DSP_nr, Byte))
         push_datadle(MON_MB_READ)
-        push_datadle(CType(0, Byte))
+        push_datadle(0)
         push_datadle(CType((lnt >> 8) And &HFF, Byte))
         push_datadle(CType((lnt) And &HFF, Byte))
 
@@ -421,14 +421,14 @@ Module MimeTiaProt
         push_data(STX)
         push_datadle(CType(DSP_nr, Byte))
         push_datadle(MON_MB_WRITE)
-        push_datadle(CType(0, Byte))
+        push_datadle(0)
         push_datadle(CType((lnt >> 8) And &HFF, Byte))
         push_datadle(CType((lnt) And &HFF, Byte))
 
         For i As Integer = 0 To Count - 1
             push_datadle(CType((MB_addresses(i) >> 8) And &HFF, Byte))
             push_datadle(CType((MB_addresses(i)) And &HFF, Byte))
-            push_datadle(CType(2, Byte))
+            push_datadle(2)
             ' Data value, most significant byte first.
             push_datadle(CType((MB_datas(i) >> 24) And &HFF, Byte))
             push_datadle(CType((MB_datas(i) >> 16) And &HFF, Byte))
@@ -549,8 +549,8 @@ Module MimeTiaProt
                                     If MimeTia_address >= MimeTia_buffer.Length Then
                                         Throw New IO.IOException("Received frame too long!")
                                     End If
-                                    push_data(CType(tmp(i), Byte))
-                                    calc_chksum(MimeTia_chksum, CType(tmp(i), Byte))
+                                    push_data(tmp(i))
+                                    calc_chksum(MimeTia_chksum, tmp(i))
                                 End If
                             End If
                         End If
@@ -597,7 +597,7 @@ Module MimeTiaProt
 
         ' Commands without a body return a one-element array holding 0, which Send_PRG and
         ' Erase_Flash read as success.
-        Select Case CByte(MimeTia_buffer(1))
+        Select Case MimeTia_buffer(1)
             Case BOOT_SEND_API
             Case BOOT_RD
             Case BOOT_WR

@@ -186,7 +186,7 @@ Public Class MimeTia_Downloader
             BOOTJUMPER_is_checked = Me.RB_ProgramType_BootJumper.Checked
             BOOT_is_checked = Me.RB_ProgramType_Boot.Checked
             SW_file_path = SW_file.Text
-            SerialNumber_text = SerialNumber.Text.ToString
+            SerialNumber_text = SerialNumber.Text
             SWVERIFY_is_checked = CB_VerifyProgram.Checked
 
             ' Set here, so a second click before the thread runs finds it.
@@ -214,7 +214,7 @@ Public Class MimeTia_Downloader
         DSP.Set_Timeout(Command_timeout)
 
         Do
-            Select Case CType(Download_State, DownloaderSteps)
+            Select Case Download_State
 
                 Case DownloaderSteps.DL_WRITE_HEADER
                     Status_messages.Add("--== Downloading Started @! ==--")
@@ -601,7 +601,7 @@ Public Class MimeTia_Downloader
     End Sub
 
     Private Sub IP_Address_TextChanged(sender As Object, e As EventArgs) Handles IP_Address.TextChanged
-        Port.IP_Address = IP_Address.Text.ToString
+        Port.IP_Address = IP_Address.Text
         If settings_loading = False Then Settings_save()
     End Sub
 
@@ -659,7 +659,7 @@ Public Class MimeTia_Downloader
         SW_Reader.CheckFileExists = True
         SW_Reader.ShowDialog()
         If SW_Reader.FileName <> "" Then
-            SW_file.Text = SW_Reader.FileName.ToString
+            SW_file.Text = SW_Reader.FileName
         End If
 
     End Sub
