@@ -14,7 +14,7 @@ Module MhxReader
         Dim state As Integer
         Dim sub_field As String
         Dim new_start_address As Boolean
-        Dim low_nibble_address As Boolean
+        Dim high_byte_next As Boolean
         Dim row_length As Double
         Dim crc As UInt32
 
@@ -23,7 +23,7 @@ Module MhxReader
         address = 0
         row_length = 0
         crc = 0
-        low_nibble_address = True
+        high_byte_next = True
         new_start_address = True
         Try
             While objReader.Peek <> -1
@@ -70,7 +70,7 @@ Module MhxReader
                         Case READ_ADDRESS
                             ' Address bytes arrive most significant first, so for S2 the bytes 01
                             ' 23 45 give 0x01*65536 + 0x23*256 + 0x45 = 0x012345.
-                            address = address + Convert.ToDouble(CDec("&h" & sub_field)) * Math.Pow(2, (address_bytes - 1) * 8)
+                            address = address + CDec("&h" & sub_field) * Math.Pow(2, (address_bytes - 1) * 8)
                             crc = crc + CDec("&h" & sub_field)
                             address_bytes = address_bytes - 1
                             row_length = row_length - 1
@@ -93,20 +93,20 @@ Module MhxReader
                                 state = READ_DATA
                             End If
                         Case READ_DATA
-                            If low_nibble_address Then
+                            If high_byte_next Then
                                 ' Two data bytes form one 16-bit word with the first byte high, so
                                 ' 12 34 stores 0x1234, and the address advances once per word, not
                                 ' per byte.
                                 Memory.Buffer(address) = CDec("&h" & sub_field) * 16 ^ 2
                                 crc = crc + CDec("&h" & sub_field)
                                 row_length = row_length - 1
-                                low_nibble_address = False
+                                high_byte_next = False
                             Else
                                 Memory.Buffer(address) = Memory.Buffer(address) + CDec("&h" & sub_field)
                                 crc = crc + CDec("&h" & sub_field)
                                 address = address + 1
                                 row_length = row_length - 1
-                                low_nibble_address = True
+                                high_byte_next = True
                             End If
                             ' The count includes the checksum byte, so when one byte remains the
                             ' next pair is the checksum.

@@ -23,11 +23,11 @@ Module MotorolaHEXTool
     Public Function Reader(ByVal objReader As System.IO.StreamReader, ByVal Memory As DSP_Memory) As Boolean
         Dim actual_substring, actual_text As String
         Dim state As Integer = WAIT_FOR_Sx_CHAR
-        Dim useful_slot, S_number As Integer
+        Dim data_slot, S_number As Integer
         Dim row_length As Double
         Dim crc As UInt32
-        Dim ready, first_address As Boolean
-        ready = True
+        Dim high_byte_next, first_address As Boolean
+        high_byte_next = True
         first_address = True
         Try
             ' Each line is walked two characters at a time, so the record type, every byte and the
@@ -68,18 +68,18 @@ Module MotorolaHEXTool
                         Case READ_ROW_LEN
                             ' The count covers the address, data and checksum bytes, and is
                             ' decremented as each one is read.
-                            row_length = Convert.ToDouble(CDec("&h" & actual_substring))
+                            row_length = CDec("&h" & actual_substring)
                             crc += CDec("&h" & actual_substring)
                             state = READ_ADDRESS
                         Case READ_ADDRESS
                             ' Address bytes arrive most significant first. For S2, the bytes 01 23
                             ' 45 add up to 0x01*65536 + 0x23*256 + 0x45 = 0x012345.
-                            useful_slot += Convert.ToDouble(CDec("&h" & actual_substring)) * (2 ^ ((S_number - 1) * 8))
+                            data_slot += CDec("&h" & actual_substring) * (2 ^ ((S_number - 1) * 8))
                             crc += CDec("&h" & actual_substring)
                             S_number -= 1
                             row_length -= 1
                             If S_number = 0 Then
-                                start_address = CUInt(useful_slot)
+                                start_address = CUInt(data_slot)
                                 ' Only the first record clears memory, so every later record adds
                                 ' to the image being built.
                                 If first_address Then
@@ -98,22 +98,22 @@ Module MotorolaHEXTool
                                 state = READ_DATA
                             End If
                         Case READ_DATA
-                            ' ready alternates between the high and low byte of a word. It is not
-                            ' reset per line, so the pairing carries on across record boundaries.
-                            If ready Then
+                            ' high_byte_next alternates between the high and low byte of a word. It is
+                            ' not reset per line, so the pairing carries on across record boundaries.
+                            If high_byte_next Then
                                 ' The high byte is multiplied by 256, and the address advances
                                 ' only after the low byte is added; for example, 12 then 34 stores
                                 ' 0x1234.
-                                Memory.Buffer(useful_slot) = Math.Round(Convert.ToDouble(CDec("&h" & actual_substring)) * 256)
+                                Memory.Buffer(data_slot) = CDec("&h" & actual_substring) * 256
                                 crc += CDec("&h" & actual_substring)
                                 row_length -= 1
-                                ready = False
+                                high_byte_next = False
                             Else
-                                Memory.Buffer(useful_slot) = Memory.Buffer(useful_slot) + CDec("&h" & actual_substring)
+                                Memory.Buffer(data_slot) = Memory.Buffer(data_slot) + CDec("&h" & actual_substring)
                                 crc += CDec("&h" & actual_substring)
-                                useful_slot += 1
+                                data_slot += 1
                                 row_length -= 1
-                                ready = True
+                                high_byte_next = True
                             End If
                             ' A count of 1 means only the checksum byte is left.
                             If row_length = 1 Then state = READ_CRC
@@ -124,17 +124,17 @@ Module MotorolaHEXTool
                             If CDec("&h" & actual_substring) = (255 - (crc And &HFF)) Then
                                 '' CRC ok
                                 crc = 0
-                                ' useful_slot and crc must start from zero, because the next
-                                ' record's address is summed into useful_slot.
+                                ' data_slot and crc must start from zero, because the next
+                                ' record's address is summed into data_slot.
                                 row_length = 0
-                                end_address = useful_slot
-                                useful_slot = 0
+                                end_address = data_slot
+                                data_slot = 0
                             Else
                                 ''Mistakes in the crc computation
                                 crc = 0
                                 row_length = 0
-                                end_address = useful_slot
-                                useful_slot = 0
+                                end_address = data_slot
+                                data_slot = 0
                                 MsgBox("CRC error!!!")
                                 Reader = True
                                 ' Reading stops here, but the last block is still closed below.
