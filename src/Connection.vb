@@ -137,8 +137,7 @@ Public Class Connection
         Dim temp(0) As Byte
         If Port = "TCP/IP" Then
             If networkStream.CanRead And networkStream.DataAvailable Then
-                temp(0) = networkStream.ReadByte()
-                Return temp(0)
+                Return networkStream.ReadByte()
             Else
                 Return 0
             End If

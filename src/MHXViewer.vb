@@ -11,7 +11,6 @@ Public Class MHXViewer
 
     Private SW_buffer As New DSP_Memory
 
-    Private FileName_text As Stream
     Private objReader As StreamReader
     Private SWLoaded As Boolean = False
 
@@ -56,7 +55,6 @@ Public Class MHXViewer
     Public Sub FillTextBoxFromMHX(ByRef TextBox As RichTextBox, ByRef DSPMemory As DSP_Memory, ByVal StartAddress As UInt32, ByVal EndAddress As UInt32)
         Dim tempstring As String
         Dim aktstring As String = ""
-        Dim now_time As Date = Now
 
         TextBox.Clear()
 

@@ -381,7 +381,6 @@ Module MimeTiaProt
     End Function
 
     Public Function MB_Read(ByVal DSP_nr As UInt32, ByVal MB_addresses() As UInt32, ByVal Count As UInt32) As UInt32()
-        Dim tmp(Count) As Integer
         ' Payload length 3: two address bytes and one count byte. Only MB_addresses(0) is sent.
         Dim lnt As Integer = 3
 
@@ -411,7 +410,6 @@ Module MimeTiaProt
     End Function
 
     Public Function MB_Write(ByVal DSP_nr As UInt32, ByVal MB_addresses() As UInt32, ByVal MB_datas() As UInt32, ByVal Count As UInt32) As UInt32()
-        Dim tmp(Count) As Integer
         ' Seven payload bytes per register: two address bytes, the constant 2 and four data bytes,
         ' so Count = 3 gives 21. MB_addresses and MB_datas need at least Count entries.
         Dim lnt As Integer = Count * 7
@@ -448,8 +446,6 @@ Module MimeTiaProt
     End Function
 
     Public Function Read() As UInt32()
-        Dim tmp(1000) As Integer
-
         MimeTia_chksum = &HFFFF
         MimeTia_address = 0
         push_data(STX)
@@ -589,7 +585,6 @@ Module MimeTiaProt
         command = MimeTia_buffer(2)
 
         lnt = MimeTia_buffer(3) * 256 + MimeTia_buffer(4)
-        ReDim tmp(0)
 
         If DSP_nr <> (CType(GlobalVariables.DSP_nr_text, Long) Or &H80) Then
             'DSP return message not correct

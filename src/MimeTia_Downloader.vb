@@ -809,10 +809,8 @@ Public Class MimeTia_Downloader
     Public Function SendRange(ByVal start_address As UInteger, ByVal end_address As UInteger, ByVal Memory As DSP_Memory, ByVal Type As MUCIProtocol.DownloadType_t) As Boolean
         Dim current_addr = start_address
         Dim Data_part() As UInt16
-        Dim SendBlock_end_address = end_address
-        Dim next_address As UInteger = PACKAGE_SIZE
 
-        Do While current_addr <= SendBlock_end_address
+        Do While current_addr <= end_address
             If current_addr + PACKAGE_SIZE <= end_address Then
                 ' ReDim x(n) makes n + 1 elements, so Data_part has one spare slot. The word count
                 ' passed to DSP.Send_PRG is what gives the length, not the array size.
@@ -829,7 +827,7 @@ Public Class MimeTia_Downloader
                 If DSP.Send_PRG(current_addr, end_address - current_addr + 1, package_number, Data_part, Type) Then Return True
             End If
             package_number += 1
-            current_addr = current_addr + next_address
+            current_addr = current_addr + PACKAGE_SIZE
         Loop
     End Function
 
