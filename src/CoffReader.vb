@@ -48,7 +48,7 @@ Public Class CoffReader
         Dim AuxiliaryEntriesNumber As Byte
     End Structure
 
-    Public Structure AuxiliaryEntrySrtuct
+    Public Structure AuxiliaryEntryStruct
         Dim SectionLength As UInt32
         Dim RelocationEntriesNumber As UInt16
         Dim LineNumberEntriesNumber As UInt16
@@ -255,7 +255,7 @@ Public Class CoffReader
         Return SymbolName
     End Function
 
-    Private Function ReadAuxiliaryEntry(ByVal objBinaryReader As System.IO.BinaryReader, ByRef AuxiliaryEntry As AuxiliaryEntrySrtuct) As Boolean
+    Private Function ReadAuxiliaryEntry(ByVal objBinaryReader As System.IO.BinaryReader, ByRef AuxiliaryEntry As AuxiliaryEntryStruct) As Boolean
         Dim bytes() As Byte
         Try
             'comment:
@@ -607,7 +607,7 @@ Public Class CoffReader
         Dim DerivedTypeString1 As String = ""
         Dim DerivedTypeString2 As String = ""
         Dim ElementTypeString As String = ""
-        Dim ElementDerivedTypeStringr As String = ""
+        Dim ElementDerivedTypeString As String = ""
 
         'Check if file exists
         If System.IO.File.Exists(Path) Then
@@ -718,14 +718,14 @@ Public Class CoffReader
                                 ElementType = BitConverter.ToUInt32(Symbols(i + 1).Name, 0)
                                 Dimension = (Symbols(i + 1).Value And &HFFFF0000) >> 16
                                 ElementTypeString = BasicTypeString
-                                ElementDerivedTypeStringr = DerivedTypeString2
+                                ElementDerivedTypeString = DerivedTypeString2
                             Else
                                 ElementCount = 0
                                 ElementSize = 0
                                 ElementType = 0
                                 Dimension = 0
                             End If
-                            ProcessArray(ElementCount, ElementSize, ElementType, TempAddress, ElementTypeString, ElementDerivedTypeStringr, SymbolName, Dimension)
+                            ProcessArray(ElementCount, ElementSize, ElementType, TempAddress, ElementTypeString, ElementDerivedTypeString, SymbolName, Dimension)
 
                             'Check if element is structure
                         ElseIf BasicTypeString = "STRUCT" Then

@@ -25,29 +25,29 @@ Module IntelHEXTool
     Public Function IntelHEXTool_Reader(ByVal objReader As StreamReader, ByVal Memory As DSP_Memory) As Boolean
         Dim Address_32 As UInt32
         Dim Extended_Address As UInt32
-        Dim Prev_Length As UInt32
+        Dim Next_Address As UInt32
         Dim RecordType As Byte
         Dim States As Integer = STATE_GET_STARTCHAR
         Dim strLine As String
         Dim NumBytesToRead As UInt16 = 1
         Dim strCharacter As String
         Dim ByteCount As UInt16 = 0
-        Dim FullLine As UInt16
+        Dim Record_Address As UInt16
         Dim RecordData As Byte
         Dim CheckSum As UInt32
         Dim firstTime As Boolean = True
-        Dim Line_no As UInt32 = 0
+        Dim Line_position As UInt32 = 0
         Try
 
             While (objReader.Peek() <> -1)
                 strLine = objReader.ReadLine()
                 ' Mid is 1-based, so each line restarts at 1. The final checksum field starts at
                 ' Length - 1, so the loop condition still reads it.
-                Line_no = 1
+                Line_position = 1
                 ' Read line
-                While (Line_no < strLine.Length)
-                    strCharacter = Mid(strLine, CInt(Line_no), NumBytesToRead)
-                    Line_no = Line_no + NumBytesToRead
+                While (Line_position < strLine.Length)
+                    strCharacter = Mid(strLine, CInt(Line_position), NumBytesToRead)
+                    Line_position = Line_position + NumBytesToRead
                     Select Case States
                         Case STATE_GET_STARTCHAR
                             ' ascii : 
@@ -70,12 +70,12 @@ Module IntelHEXTool
                             States = STATE_GET_ADDRESS
                             Exit Select
                         Case STATE_GET_ADDRESS
-                            FullLine = Convert.ToUInt16(CDec("&h" & strCharacter))
-                            CheckSum += (FullLine >> 8 And &HFF)
-                            CheckSum += FullLine And &HFF
+                            Record_Address = Convert.ToUInt16(CDec("&h" & strCharacter))
+                            CheckSum += (Record_Address >> 8 And &HFF)
+                            CheckSum += Record_Address And &HFF
                             ' Extended_Address holds the upper 16 bits from a type 04 record. For
                             ' example, 0x0001 with offset 0x0010 gives 0x00010010.
-                            Address_32 = CUInt(Extended_Address * CDbl(65536) + FullLine)
+                            Address_32 = CUInt(Extended_Address * CDbl(65536) + Record_Address)
 
                             NumBytesToRead = 2
                             States = STATE_GET_RECORD_TYPE
@@ -91,15 +91,15 @@ Module IntelHEXTool
 
                                     ' The first data record clears Memory and opens the first
                                     ' block. A record that does not start exactly where the last
-                                    ' data ended closes that block at Prev_Length - 1 and opens a
+                                    ' data ended closes that block at Next_Address - 1 and opens a
                                     ' new one. For example, data ending before 0x1000 followed by
                                     ' a record at 0x2000 gives end 0x0FFF and start 0x2000.
                                     If firstTime Then
                                         Memory.Clear_memory()
                                         Memory.Start_Addresses.Add(Address_32)
                                         firstTime = False
-                                    ElseIf (Not (Address_32 = Prev_Length)) Then
-                                        Memory.End_Addresses.Add(Prev_Length - 1)
+                                    ElseIf (Not (Address_32 = Next_Address)) Then
+                                        Memory.End_Addresses.Add(Next_Address - 1)
                                         Memory.Start_Addresses.Add(Address_32)
                                     End If
 
@@ -130,9 +130,9 @@ Module IntelHEXTool
                             Address_32 += 1
                             ByteCount -= 1
                             If (ByteCount = 0) Then
-                                ' Prev_Length is one past the last byte written. It is used both
+                                ' Next_Address is one past the last byte written. It is used both
                                 ' to detect gaps and to set block end addresses.
-                                Prev_Length = Address_32
+                                Next_Address = Address_32
                                 NumBytesToRead = 2
                                 States = STATE_GET_CHECKSUM
                             End If
@@ -158,7 +158,7 @@ Module IntelHEXTool
                                 If (RECORD_END_OF_FILE_RECORD = RecordType) Then
                                     ' The end-of-file record closes the last block and returns at
                                     ' once, so any later lines are not read.
-                                    Memory.End_Addresses.Add(Prev_Length - 1)
+                                    Memory.End_Addresses.Add(Next_Address - 1)
                                     Return False
                                 End If
                                 NumBytesToRead = 1
@@ -172,7 +172,7 @@ Module IntelHEXTool
                 End While
             End While
             ' Input that ends without an end-of-file record still gets its last block closed.
-            Memory.End_Addresses.Add(Prev_Length - 1)
+            Memory.End_Addresses.Add(Next_Address - 1)
 
         Catch ex As Exception
             MsgBox("Other exception: " & ex.ToString)

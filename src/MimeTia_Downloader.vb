@@ -65,7 +65,7 @@ Public Class MimeTia_Downloader
     ''' settings_loading stays True while the controls are filled, so the change handlers that fire
     ''' meanwhile do not call Settings_save.
     ''' </summary>
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub MimeTia_Downloader_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = cHeader & " " & cVersion
         settings_loading = True
         ' Projects are listed only when LoadAvailableProjects returns False. Selecting index 0
@@ -584,7 +584,7 @@ Public Class MimeTia_Downloader
     ''' The IP fields are enabled only for the "TCP/IP" entry, and Port.Port takes the selected name
     ''' in every case.
     ''' </summary>
-    Private Sub Serialports_SelectedIndexChanged(sender As Object, e As EventArgs) Handles Port_List.SelectedIndexChanged
+    Private Sub Port_List_SelectedIndexChanged(sender As Object, e As EventArgs) Handles Port_List.SelectedIndexChanged
         If Port_List.SelectedItem = "TCP/IP" Then
             IP_Address.Enabled = True
             IP_Port.Enabled = True

@@ -55,9 +55,9 @@ Module Settings
         Try
             ' False overwrites the whole file. Every named entry is written in array order.
             Dim objWriter As New System.IO.StreamWriter(SettingsLocation & SettingsFileName, False)
-            For Each Settings_t As Settings_t In SettingsData
-                If (Settings_t.Name <> Nothing) Or (Settings_t.Name <> "") Then
-                    objWriter.Write(Settings_t.Name & "=" & Settings_t.Value & vbNewLine)
+            For Each Setting As Settings_t In SettingsData
+                If (Setting.Name <> Nothing) Or (Setting.Name <> "") Then
+                    objWriter.Write(Setting.Name & "=" & Setting.Value & vbNewLine)
                 End If
             Next
             objWriter.Close()
@@ -75,10 +75,10 @@ Module Settings
         Dim ParamExist As Boolean = False    'is value alread in array  
         Dim SettingsIndex As Integer = 0     'array index of specific value
 
-        For Each Settings_t As Settings_t In SettingsData
+        For Each Setting As Settings_t In SettingsData
             ' Names compare case-insensitively here. The initial slot at index 0 has Name Nothing
             ' and is skipped by this test.
-            If (Settings_t.Name <> Nothing) AndAlso (Settings_t.Name.ToUpper = Name.ToUpper) Then
+            If (Setting.Name <> Nothing) AndAlso (Setting.Name.ToUpper = Name.ToUpper) Then
                 ParamExist = True
                 Exit For
             End If
@@ -107,11 +107,11 @@ Module Settings
     '#######################################################################################
     Function SettingsGetParameter(ByVal Name As String, ByRef Value As String) As Boolean
 
-        For Each Settings_t As Settings_t In SettingsData
+        For Each Setting As Settings_t In SettingsData
             ' Exact, case-sensitive match, while SettingsSetParameter stores names upper-cased, so
             ' callers must pass the name in upper case, e.g. "PORT", to find it.
-            If Settings_t.Name = Name Then
-                Value = Settings_t.Value
+            If Setting.Name = Name Then
+                Value = Setting.Value
                 Return True
             End If
         Next

@@ -5,29 +5,29 @@ Public Class XMLReader
     ''' </summary>
     Public Function ReadXMLFile(ByVal Path As String) As Boolean
 
-        Dim smth As New DataTable
+        Dim VariableTable As New DataTable
         ' ReadXml matches rows by this table name, so it must equal the name WriteXMLFile writes.
-        smth.TableName = "ModBus_Variables"
+        VariableTable.TableName = "ModBus_Variables"
 
-        smth.Columns.Add("Name", GetType(String))
-        smth.Columns.Add("Address", GetType(UInteger))
-        smth.Columns.Add("Type", GetType(String))
-        smth.Columns.Add("Mask", GetType(UInteger))
-        smth.Columns.Add("DisplayType", GetType(UInteger))
-        Dim temp As CoffReader.VariableStruct
+        VariableTable.Columns.Add("Name", GetType(String))
+        VariableTable.Columns.Add("Address", GetType(UInteger))
+        VariableTable.Columns.Add("Type", GetType(String))
+        VariableTable.Columns.Add("Mask", GetType(UInteger))
+        VariableTable.Columns.Add("DisplayType", GetType(UInteger))
+        Dim Variable As CoffReader.VariableStruct
         If IO.File.Exists(Path) Then
             Try
-                smth.ReadXml(Path)
-                For Each r As DataRow In smth.Rows
+                VariableTable.ReadXml(Path)
+                For Each r As DataRow In VariableTable.Rows
                     ' An absent element gives DBNull, which fails conversion; variables added from
                     ' earlier rows stay in Variables.
-                    temp.Name = CStr(r.Item("Name"))
-                    temp.Address = CUInt(r.Item("Address"))
-                    temp.Type = CStr(r.Item("Type"))
-                    temp.Mask = CUInt(r.Item("Mask"))
-                    temp.DisplayType = CUInt(r.Item("DisplayType"))
+                    Variable.Name = CStr(r.Item("Name"))
+                    Variable.Address = CUInt(r.Item("Address"))
+                    Variable.Type = CStr(r.Item("Type"))
+                    Variable.Mask = CUInt(r.Item("Mask"))
+                    Variable.DisplayType = CUInt(r.Item("DisplayType"))
 
-                    Variables.Add(temp)
+                    Variables.Add(Variable)
                 Next
 
             Catch ex As Exception
@@ -48,19 +48,19 @@ Public Class XMLReader
     ''' </summary>
     Public Function WriteXMLFile(ByVal Path As String) As Boolean
 
-        Dim smth As New DataTable
-        smth.TableName = "ModBus_Variables"
+        Dim VariableTable As New DataTable
+        VariableTable.TableName = "ModBus_Variables"
 
-        smth.Columns.Add("Name", GetType(String))
-        smth.Columns.Add("Address", GetType(UInteger))
-        smth.Columns.Add("Type", GetType(String))
-        smth.Columns.Add("Mask", GetType(UInteger))
-        smth.Columns.Add("DisplayType", GetType(UInteger))
-        smth.Rows.Add("Alma", 0, "U16", 0, 0)
-        smth.Rows.Add("Korte", 1, "U16", 0, 0)
+        VariableTable.Columns.Add("Name", GetType(String))
+        VariableTable.Columns.Add("Address", GetType(UInteger))
+        VariableTable.Columns.Add("Type", GetType(String))
+        VariableTable.Columns.Add("Mask", GetType(UInteger))
+        VariableTable.Columns.Add("DisplayType", GetType(UInteger))
+        VariableTable.Rows.Add("Alma", 0, "U16", 0, 0)
+        VariableTable.Rows.Add("Korte", 1, "U16", 0, 0)
 
         Try
-            smth.WriteXml(Path)
+            VariableTable.WriteXml(Path)
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try

@@ -30,8 +30,8 @@ Public Class DownloadTests
     End Sub
 
     ''' <summary>
-    ''' The main form as Form1_Load leaves it with the given profile chosen; the download itself
-    ''' then runs on the test's thread.
+    ''' The main form as MimeTia_Downloader_Load leaves it with the given profile chosen; the
+    ''' download itself then runs on the test's thread.
     ''' </summary>
     Private Function Prepare(ByVal project As String, ByVal port As Integer, ByVal file As String, ByVal serial As String) As MimeTia_Downloader
         ProjectManager.ProjectStore.Tables.Clear()
