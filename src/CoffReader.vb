@@ -115,8 +115,7 @@ Public Class CoffReader
         Dim bytes() As Byte
 
         Try
-            'comment:
-            '   Read Coff File header
+            'Read Coff File header
             bytes = objBinaryReader.ReadBytes(FileHeaderLength)
             FileHeader.VersionID = BitConverter.ToUInt16(bytes, 0)
             FileHeader.SectionNumber = BitConverter.ToUInt16(bytes, 2)
@@ -138,8 +137,7 @@ Public Class CoffReader
         Dim bytes() As Byte
 
         Try
-            'comment:
-            '   Read Coff Optional File header
+            'Read Coff Optional File header
             bytes = objBinaryReader.ReadBytes(OptionalFileHeaderLength)
             OptionalFileHeader.MagicNumber = BitConverter.ToUInt16(bytes, 0)
             OptionalFileHeader.VersionStamp = BitConverter.ToUInt16(bytes, 2)
@@ -159,8 +157,7 @@ Public Class CoffReader
     Private Function ReadSectionHeader(ByVal objBinaryReader As System.IO.BinaryReader, ByRef SectionHeader As SectionHeaderStruct) As Boolean
         Dim bytes() As Byte
         Try
-            'comment:
-            '   Read Coff Section header
+            'Read Coff Section header
             bytes = objBinaryReader.ReadBytes(SectionHeaderLength)
 
             'Convert name to string
@@ -188,8 +185,7 @@ Public Class CoffReader
     Private Function ReadSymbolEntry(ByVal objBinaryReader As System.IO.BinaryReader, ByRef SymbolEntry As SymbolEntryStruct) As Boolean
         Dim bytes() As Byte
         Try
-            'comment:
-            '   Read Symbol entry
+            'Read Symbol entry
             bytes = objBinaryReader.ReadBytes(SymbolEntryLength)
 
             'Copy raw name bytes
@@ -258,8 +254,7 @@ Public Class CoffReader
     Private Function ReadAuxiliaryEntry(ByVal objBinaryReader As System.IO.BinaryReader, ByRef AuxiliaryEntry As AuxiliaryEntryStruct) As Boolean
         Dim bytes() As Byte
         Try
-            'comment:
-            '   Read auxiliary entry
+            'Read auxiliary entry
             bytes = objBinaryReader.ReadBytes(AuxiliaryEntryLength)
 
             AuxiliaryEntry.SectionLength = BitConverter.ToUInt32(bytes, 0)
@@ -616,8 +611,7 @@ Public Class CoffReader
                 ActiveTags.Clear()
                 objBinaryReader = New System.IO.BinaryReader(System.IO.File.OpenRead(Path))
 
-                'comment:
-                '   Read Coff File header
+                'Read Coff File header
                 Dim FileHeader As FileHeaderStruct
                 If ReadFileHeader(objBinaryReader, FileHeader) Then
                     objBinaryReader.Close()
@@ -637,14 +631,12 @@ Public Class CoffReader
                     End If
                 End If
 
-                'comment:
-                '   Read Coff Section Headers
+                'Read Coff Section Headers
                 Dim SectionHeaderData(FileHeader.SectionNumber - 1) As SectionHeaderStruct
                 For i As Integer = 0 To FileHeader.SectionNumber - 1
                     ReadSectionHeader(objBinaryReader, SectionHeaderData(i))
                 Next
 
-                'comment:
                 'Read symbol table
                 'The symbol table has to fit inside the file
                 If CLng(FileHeader.SymbolTableStartAddress) + CLng(FileHeader.SymbolTableEntryNumber) * SymbolEntryLength > objBinaryReader.BaseStream.Length Then
@@ -689,7 +681,6 @@ Public Class CoffReader
                         DerivedTypeString1 = GetDerivedTypeSpec1(Symbols(i))
                         DerivedTypeString2 = GetDerivedTypeSpec2(Symbols(i))
 
-                        'comment:
                         'Check if symbol is pointer
                         If DerivedTypeString1 = "PTR" Then
                             'create global variable
@@ -702,7 +693,6 @@ Public Class CoffReader
                             End With
                             Variables.Add(Variable)
 
-                            'comment:
                             'Check if symbol is array
                         ElseIf DerivedTypeString1 = "ARRAY" Then
                             Dim TempAddress As UInt32 = Symbols(i).Value

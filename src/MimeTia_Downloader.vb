@@ -249,7 +249,7 @@ Public Class MimeTia_Downloader
                         ' The range is that of an unsigned 32-bit value, so the serial fits in the
                         ' two 16-bit words written later. The serial is checked only in the two
                         ' boot modes.
-                        If CDec(SerialNumber_text) >= 0 And CDec(SerialNumber_text) <= 4294967295 Then
+                        If CDec(SerialNumber_text) >= 0 And CDec(SerialNumber_text) <= UInt32.MaxValue Then
                             Status_messages.Add("Serialnumber OK!")
                         Else
                             Status_messages.Add("Serial must be between 0 and 4294967295!")
@@ -676,7 +676,7 @@ Public Class MimeTia_Downloader
             If ProjectFromStore.Rows(0).Item("Project_name") = CB_ProjectList.SelectedItem.ToString Then
                 Try
                     cHeader = ProjectFromStore.Rows(0).Item("Project_name")
-                    Me.Text = cHeader & " downloader 0.51"
+                    Me.Text = cHeader & " downloader " & cVersion
 
                     Address_size = ProjectFromStore.Rows(0).Item("Address_size")
                     Addressable_size = ProjectFromStore.Rows(0).Item("Addressable_size")
